@@ -1,0 +1,15 @@
+Option Strict On
+Option Explicit On
+
+
+
+Partial Public Class Application
+    
+    Friend ReadOnly Property Info() As Global.Microsoft.VisualBasic.ApplicationServices.AssemblyInfo
+        <Global.System.Diagnostics.DebuggerHidden()>  _
+        Get
+            Dim Current As Global.Microsoft.VisualBasic.ApplicationServices.AssemblyInfo = New Global.Microsoft.VisualBasic.ApplicationServices.AssemblyInfo(Global.System.Reflection.Assembly.GetExecutingAssembly())
+            Return Current
+        End Get
+    End Property
+End Class

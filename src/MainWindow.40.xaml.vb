@@ -1,0 +1,4 @@
+Partial Class MainWindow
+    Inherits System.Windows.Window
+
+End Class
