@@ -202,7 +202,7 @@ Partial Public Class MainWindow
         For I = TempCanvas.Children.Count - 1 To 1 Step -1
             Dim El As Object = TempCanvas.Children(I)
             Select Case CStr(El.GetType.ToString)
-                Case "BraleTra.Picture"
+                Case "BraleTra.PictureControl"
                     El.Source = Nothing
                 Case "System.Windows.Controls.MediaElement"
                     If El.Source IsNot Nothing Then
@@ -222,7 +222,7 @@ Partial Public Class MainWindow
                             End If
                         End If
                     End If
-                Case "BraleTra.Switcher"
+                Case "BraleTra.SlideShow"
                     El.Clear()
                 Case "Awesomium.Windows.Controls.WebControl"
                     El.Close()
@@ -292,7 +292,7 @@ Partial Public Class MainWindow
 
     Private Sub TempSetLines(ByVal Amount As Double)
         For I As Integer = 1 To ScreensV.Value + 1
-            Dim TPX As Line = TempPaper.FindName("TPX" & I)
+            Dim TPX As Line = TempPaper.FindName(If(I < 7, "TPX", "GuideLine") & I)
             TPX.X1 = Amount * I
             TPX.X2 = Amount * I
         Next

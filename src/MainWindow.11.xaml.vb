@@ -172,10 +172,10 @@ Partial Public Class MainWindow
                                         If CC = "" Then Exit Select ' none
                                         Dim TObj As ObjectControl = TempObject.Items.Item(FindType("TempObject", C.Type))
                                         ' The control is matched by its full type name, so
-                                        ' renaming Picture or the BraleTra namespace makes this
+                                        ' renaming PictureControl or the BraleTra namespace makes this
                                         ' branch silently do nothing.
                                         Select Case chk.GetType().ToString
-                                            Case "BraleTra.Picture"
+                                            Case "BraleTra.PictureControl"
                                                 chk.Source = GetBitMap(DoUri(CC, chk.Name, "image", Nothing))
                                                 TObj.Source = CC
                                             Case "System.Windows.Controls.MediaElement"

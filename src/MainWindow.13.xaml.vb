@@ -172,7 +172,6 @@ Partial Public Class MainWindow
                 ' RD makes the element build from one row only; every later row reruns just the
                 ' effect block, so the last row's effect values remain on Itm.
                 If RD = False Then
-                    DR.Read()
                     Try
                         DT = DR.GetString(2)
                         Itm.ObjName = DR.GetString(3)

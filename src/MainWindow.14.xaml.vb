@@ -245,7 +245,7 @@ Partial Public Class MainWindow
                         ' listed in both places, or it falls to ForeGround/BorderBrush.
                         Select Case CurrentSelection.GetType.ToString
                             Case "System.Windows.Shapes.Rectangle", "System.Windows.Shapes.Ellipse",
-                                "BraleTra.PolyStar", "BraleTra.Arrow"
+                                "BraleTra.StarPolygon", "BraleTra.ArrowControl"
                                 CurrentSelection.Fill = TempCP.BrushColour
                             Case Else
                                 CurrentSelection.ForeGround = TempCP.BrushColour
@@ -267,7 +267,7 @@ Partial Public Class MainWindow
                 If CurrentSelection IsNot Nothing Then
                     Select Case CurrentSelection.GetType.ToString
                         Case "System.Windows.Shapes.Rectangle", "System.Windows.Shapes.Ellipse",
-                            "BraleTra.PolyStar", "BraleTra.Arrow"
+                            "BraleTra.StarPolygon", "BraleTra.ArrowControl"
                             CurrentSelection.Stroke = TempCP.BrushColour
                         Case Else
                             CurrentSelection.BorderBrush = TempCP.BrushColour

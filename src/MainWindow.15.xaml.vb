@@ -82,7 +82,7 @@ Partial Public Class MainWindow
                     ' listed element types.
                     If (Now.Subtract(TempPaperDCTime).TotalMilliseconds < 500) And CurrentSelection IsNot Nothing Then
                         Select Case CurrentSelection.GetType.ToString
-                            Case "BraleTra.Banner", "BraleTra.Picture", "System.Windows.Controls.MediaElement", "BraleTra.Switcher", "Awesomium.Windows.Controls.WebControl", "System.Windows.Controls.RichTextBox" : SourceVChange()
+                            Case "BraleTra.ScrollBanner", "BraleTra.PictureControl", "System.Windows.Controls.MediaElement", "BraleTra.SlideShow", "Awesomium.Windows.Controls.WebControl", "System.Windows.Controls.RichTextBox" : SourceVChange()
                         End Select
                     Else
                         TempPaperDCPoint = TPT : TempPaperDCTime = Now
@@ -178,12 +178,12 @@ Partial Public Class MainWindow
                 ' size before the change.
                 If grw > -1 Then
                     ' A PolyStar is kept square, so the axis changed last wins.
-                    If Obj.GetType.ToString = "BraleTra.PolyStar" Then Obj.Height = Obj.Width
+                    If Obj.GetType.ToString = "BraleTra.StarPolygon" Then Obj.Height = Obj.Width
                     ' For a group, its children are scaled by the ratio of new to old size.
                     If Obj.GetType.ToString = "System.Windows.Controls.Canvas" Then TempCanvasRMdoGroup(Obj, "Width", Obj.Width / grw)
                 End If
                 If grh > -1 Then
-                    If Obj.GetType.ToString = "BraleTra.PolyStar" Then Obj.Width = Obj.Height
+                    If Obj.GetType.ToString = "BraleTra.StarPolygon" Then Obj.Width = Obj.Height
                     If Obj.GetType.ToString = "System.Windows.Controls.Canvas" Then TempCanvasRMdoGroup(Obj, "Height", Obj.Height / grh) : Return
                 End If
             Case Else
@@ -200,11 +200,11 @@ Partial Public Class MainWindow
                     ' Child positions are relative to the group, so they scale by the same factor.
                     ' Nested groups are handled by recursion.
                     Obj.Width = Obj.Width * AValue : Obj.SetValue(Canvas.LeftProperty, Obj.GetValue(Canvas.LeftProperty) * AValue)
-                    If Obj.GetType.ToString = "BraleTra.PolyStar" Then Obj.Height = Obj.Width
+                    If Obj.GetType.ToString = "BraleTra.StarPolygon" Then Obj.Height = Obj.Width
                     If Obj.GetType.ToString = "System.Windows.Controls.Canvas" Then TempCanvasRMdoGroup(Obj, Prop, AValue)
                 Case "Height"
                     Obj.Height = Obj.Height * AValue : Obj.SetValue(Canvas.TopProperty, Obj.GetValue(Canvas.TopProperty) * AValue)
-                    If Obj.GetType.ToString = "BraleTra.PolyStar" Then Obj.Width = Obj.Height
+                    If Obj.GetType.ToString = "BraleTra.StarPolygon" Then Obj.Width = Obj.Height
                     If Obj.GetType.ToString = "System.Windows.Controls.Canvas" Then TempCanvasRMdoGroup(Obj, Prop, AValue)
             End Select
         Next

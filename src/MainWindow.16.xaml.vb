@@ -330,7 +330,7 @@ Partial Public Class MainWindow
         Select Case CurrentSelection.GetType.ToString
             ' These full type names are compared as strings, so renaming a type or namespace
             ' silently turns off double-click editing for it.
-            Case "BraleTra.Banner", "BraleTra.Picture", "System.Windows.Controls.MediaElement", "BraleTra.Switcher", "Awesomium.Windows.Controls.WebControl", "System.Windows.Controls.RichTextBox"
+            Case "BraleTra.ScrollBanner", "BraleTra.PictureControl", "System.Windows.Controls.MediaElement", "BraleTra.SlideShow", "Awesomium.Windows.Controls.WebControl", "System.Windows.Controls.RichTextBox"
                 SourceVChange()
         End Select
     End Sub

@@ -297,7 +297,7 @@ Partial Public Class MainWindow
                     End If
                 End Try
             End If
-            Threading.Thread.Sleep(25)
+            System.Threading.Thread.Sleep(25)
             If CC.Status <> 0 Then
                 ' Only finished entries (1 copied, -1 failed) are passed on as progress.
                 ContListWorker.ReportProgress(0, CC)

@@ -27,7 +27,7 @@ Partial Public Class MainWindow
                         Dim OB As Object = TempCanvas.FindName(m.Name)
                         ' A Switcher holds several media children, and only those whose Tag equals
                         ' the downloaded path get the new source.
-                        If OB IsNot Nothing AndAlso OB.GetType.ToString = "BraleTra.Switcher" Then
+                        If OB IsNot Nothing AndAlso OB.GetType.ToString = "BraleTra.SlideShow" Then
                             For Each SW In OB.Children
                                 If SW.Tag = m.Path Then
                                     SW.Source = GetBitMap(New Uri(m.Path))
@@ -49,7 +49,7 @@ Partial Public Class MainWindow
                         End If
                     Case "VIDEO"
                         Dim OB As Object = TempCanvas.FindName(m.Name)
-                        If OB IsNot Nothing AndAlso OB.GetType.ToString = "BraleTra.Switcher" Then
+                        If OB IsNot Nothing AndAlso OB.GetType.ToString = "BraleTra.SlideShow" Then
                             For Each SW In OB.Children
                                 If SW.Tag = m.Path Then
                                     SW.Source = DoUriVideo(m.Path)
@@ -320,7 +320,7 @@ Partial Public Class MainWindow
             If RTBObj Is Nothing Then
                 Select Case CurrentSelection.GetType.ToString
                     ' Shapes take their colour from Fill, and other items take it from Foreground.
-                    Case "System.Windows.Shapes.Rectangle", "System.Windows.Shapes.Ellipse", "BraleTra.PolyStar", "BraleTra.Arrow"
+                    Case "System.Windows.Shapes.Rectangle", "System.Windows.Shapes.Ellipse", "BraleTra.StarPolygon", "BraleTra.ArrowControl"
                         If CurrentSelection.Fill Is Nothing Then
                             TempCP.BrushColour = System.Windows.Media.Brushes.Transparent
                         Else

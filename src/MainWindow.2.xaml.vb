@@ -27,7 +27,7 @@ Partial Public Class MainWindow
     Private Property WinH As Double = 0d                    'Screen Height
     Private Property CancelSelect As Boolean = False        'Cancels Event when Digital Signage Changes
     Private Property NoneSelected As Boolean = False        'Avoids Event from running when no Objects are selected
-    Private Property DigiSignSel As DigitalSignClass = Nothing
+    Private Property DigiSignSel As Object = Nothing
     Private Property DigiSignSelInd As Int64 = -1
     Private Property DigiDisable As Boolean = False         'Turns off the Prompt to save signage if declined or if auto saving off locations
     Private Property DigitalA As Boolean = False            'Shows Label and setting buttons are active
@@ -49,7 +49,7 @@ Partial Public Class MainWindow
     Private TCRcr As Cursor = Cursors.Arrow                 'Template Change Cursor storage
     Private TCRwd As Double = 0d                            'Template Change Object Width Storage
     Private TCRht As Double = 0d                            'Template Change Object Height Storage
-    Private TempObjectSel As TemplateImage = Nothing        'Template change
+    Private TempObjectSel As Object = Nothing        'Template change
     Private TempObjectSelInd As Int64 = -1
     Private TempDisable As Boolean = False
     Private TemplateA As Boolean = False
@@ -120,7 +120,7 @@ Partial Public Class MainWindow
     Private Ignore As Boolean = False
 
     Private WList As New List(Of Window)
-    Private SystFileSel As ContClass = Nothing
+    Private SystFileSel As Object = Nothing
     Private TempLoadErr As String = ""
     ''' <summary>
     ''' Also starts with a backslash for appending to a folder path.
@@ -155,7 +155,7 @@ Partial Public Class MainWindow
     Private ProductA As Boolean = False
     Private ProdDelList As New List(Of ProductItem)
 
-    Private ProdListSel As ListClass = Nothing
+    Private ProdListSel As Object = Nothing
     Private ProdListSelInd As Long = 0
 
     Private UsingRender As Boolean = False
@@ -594,7 +594,7 @@ Partial Public Class MainWindow
             Case "LOADTEMP"
                 ' The template load does its real work in TempAction on the UI thread once this
                 ' short sleep completes, so the worker only defers it.
-                Threading.Thread.Sleep(10)
+                System.Threading.Thread.Sleep(10)
         End Select
     End Sub
     Private Sub BG_End(sender As Object, e As RunWorkerCompletedEventArgs)

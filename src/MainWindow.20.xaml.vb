@@ -17,7 +17,7 @@ Partial Public Class MainWindow
             ' namespace stops its case from matching without any error. Any other type falls
             ' through and does nothing.
             Select Case CurrentSelection.GetType.ToString
-                Case "BraleTra.Picture"
+                Case "BraleTra.PictureControl"
                     ' The picker opens at the location of the element's current stored source.
                     FN = GetFile("Image", "Select Image...", GetSource(TempObject.SelectedItem.Source))
                     If FN = "" Then
@@ -38,7 +38,7 @@ Partial Public Class MainWindow
                     End If
                     TempObject.SelectedItem.Source = FN
                     NameUpdate(TempFileName)
-                Case "BraleTra.Switcher"
+                Case "BraleTra.SlideShow"
                     FN = GetFile("Switcher", "Select Content...", GetSource(TempObject.SelectedItem.Source))
                     If FN = "" Then
                         Exit Sub
@@ -100,7 +100,7 @@ Partial Public Class MainWindow
                     mbe.RoutedEvent = System.Windows.Input.Mouse.PreviewMouseUpEvent
                     mbe.Source = Me
                     TempPaper.RaiseEvent(mbe)
-                Case "BraleTra.Banner"
+                Case "BraleTra.ScrollBanner"
                     DisableControls = True
                     DisableType = 2
                     RTBanner = CurrentSelection
@@ -261,7 +261,7 @@ Partial Public Class MainWindow
         If CurrentSelection Is Nothing Then Exit Sub
         TemplateA = True
         Select Case CurrentSelection.GetType.ToString
-            Case "BraleTra.Arrow"
+            Case "BraleTra.ArrowControl"
                 CurrentSelection.ArrowLength = BoxRXV.Value
             Case Else
                 CurrentSelection.RadiusX = BoxRXV.Value
@@ -273,7 +273,7 @@ Partial Public Class MainWindow
         TemplateA = True
 
         Select Case CurrentSelection.GetType.ToString
-            Case "BraleTra.Arrow"
+            Case "BraleTra.ArrowControl"
                 CurrentSelection.TailWidth = BoxRYV.Value
             Case Else
                 CurrentSelection.RadiusY = BoxRYV.Value
@@ -347,7 +347,7 @@ Partial Public Class MainWindow
         ' Shapes keep their border in Stroke, while controls use BorderBrush. A Nothing brush is
         ' shown to the picker as Transparent.
         Select Case CurrentSelection.GetType.ToString
-            Case "System.Windows.Shapes.Rectangle", "System.Windows.Shapes.Ellipse", "BraleTra.PolyStar", "BraleTra.Arrow"
+            Case "System.Windows.Shapes.Rectangle", "System.Windows.Shapes.Ellipse", "BraleTra.StarPolygon", "BraleTra.ArrowControl"
                 If CurrentSelection.Stroke Is Nothing Then
                     TempCP.BrushColour = Brushes.Transparent
                 Else
@@ -369,7 +369,7 @@ Partial Public Class MainWindow
         Select Case CurrentSelection.GetType.ToString
             ' Shapes take a single StrokeThickness. Other elements get the same width on all four
             ' sides.
-            Case "System.Windows.Shapes.Rectangle", "System.Windows.Shapes.Ellipse", "BraleTra.PolyStar", "BraleTra.Arrow"
+            Case "System.Windows.Shapes.Rectangle", "System.Windows.Shapes.Ellipse", "BraleTra.StarPolygon", "BraleTra.ArrowControl"
                 CurrentSelection.StrokeThickness = BorderV.Value
             Case Else
                 CurrentSelection.BorderThickness = New Thickness(BorderV.Value)

@@ -187,9 +187,9 @@ Partial Public Class MainWindow
             Select Case Objt.GetType().ToString()
                 ' Brushes are restored only for these types. Other types keep whatever brush they
                 ' currently have.
-                Case "System.Windows.Shapes.Rectangle", "System.Windows.Shapes.Ellipse", "BraleTra.PolyStar", "BraleTra.Arrow"
+                Case "System.Windows.Shapes.Rectangle", "System.Windows.Shapes.Ellipse", "BraleTra.StarPolygon", "BraleTra.ArrowControl"
                     Objt.Fill = DBSetBrush(Itm.ForeColour, Objt.Name, "Fill")
-                Case "BraleTra.Banner", "System.Windows.Controls.RichTextBox", "System.Windows.Controls.TextBlock"
+                Case "BraleTra.ScrollBanner", "System.Windows.Controls.RichTextBox", "System.Windows.Controls.TextBlock"
                     Objt.ForeGround = DBSetBrush(Itm.ForeColour, Objt.Name, "Foreground")
             End Select
         End If

@@ -77,11 +77,11 @@ Partial Public Class MainWindow
                 Tabs.FindName(Name).Fill = MySolidColorBrush
             Case "System.Windows.Shapes.Ellipse"
                 Tabs.FindName(Name).Fill = MySolidColorBrush
-            Case "BraleTra.PolyStar"
+            Case "BraleTra.StarPolygon"
                 Tabs.FindName(Name).Fill = MySolidColorBrush
-            Case "BraleTra.Arrow"
+            Case "BraleTra.ArrowControl"
                 Tabs.FindName(Name).Fill = MySolidColorBrush
-            Case "BraleTra.Banner"
+            Case "BraleTra.ScrollBanner"
                 Tabs.FindName(Name).ForeGround = MySolidColorBrush
             Case "System.Windows.Controls.RichTextBox"
                 Tabs.FindName(Name).ForeGround = MySolidColorBrush

@@ -223,6 +223,7 @@ Partial Public Class MainWindow
                         My.Settings.UpgradeBD = False
                         My.Settings.Save()
                     End If
+                    If UG.IsBusy = False Then UG.RunWorkerAsync()
                 End If
                 STComboUpdate("LOGIN", 90, 100)
 

@@ -104,7 +104,7 @@ Partial Public Class MainWindow
             Return Nothing
         End Try
     End Function
-    Private Sub DSBW_Start()
+    Private Sub DSBW_Start() Handles PlayDRefresh.Click
         If DisplayScheduleWorker.IsBusy Then
             Try
                 DisplayScheduleWorker.CancelAsync()

@@ -4,7 +4,7 @@ Imports System.Windows.Media
 
 Partial Public Class MainWindow
     Inherits Window
-    Private Sub FillList(UC As String, WH As String, SelID As Long) ' Fill Screen with List for WindowLocal
+    Private Sub FillList(UC As String, Optional WH As String = "", Optional SelID As Long = 0) ' Fill Screen with List for WindowLocal
         Dim SQL As String = ""
         Dim FoundID As Long = -1, NewID As Long = -1, mo As Integer = 0, HQ As String = ""
         Dim TextEnd As Integer = 1, ColNo As Integer = 0, ScheR As Integer = 190
@@ -150,7 +150,7 @@ Partial Public Class MainWindow
                     Case "PlaySID" '> Player List
                         FoundID = Tabs.FindName(UC).Items.Add(New ListClass(DR.GetValue(0), DR.GetString(1) & " - " & DR.GetString(2) & " - " & DR.GetString(3), "", DR.GetString(1), DR.GetInt32(4)))
                     Case "PlaySize1", "PlaySize2", "PlaySize3", "PlaySize4", "PlaySize5", "PlaySize6", "PlaySize7", "PlaySize8", "PlaySize9", "PlaySize10", "PlaySize11", "PlaySize12", "PlaySize13", "PlaySize14" '>PlayerList - Screens Size
-                        FoundID = Tabs.FindName(UC).Items.Add(New ListClass(TextEnd, DR.GetString(1), DR.GetString(0)))
+                        FoundID = Tabs.FindName(UC).Items.Add(New ListClass(TextEnd, DR.GetString(1), DR.GetString(0), ""))
                     Case "PlayUnitList1", "PlayUnitList2", "PlayUnitList3", "PlayUnitList4", "PlayUnitList5", "PlayUnitList6", "PlayUnitList7", "PlayUnitList8", "PlayUnitList9", "PlayUnitList10", "PlayUnitList11", "PlayUnitList12", "PlayUnitList13", "PlayUnitList14" '>PlaySize - Player Units
                         FoundID = Tabs.FindName(UC).Items.Add(FillListAddTB(Brushes.Transparent.ToString, DR.GetString(1), DR.GetString(0)))
                     Case "TempList", "DigiTempList" '>TemplateList

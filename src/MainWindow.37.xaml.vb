@@ -338,12 +338,12 @@ Partial Public Class MainWindow
                             Me.Dispatcher.BeginInvoke(
                                 DispatcherPriority.Normal,
                                 Sub()
-                                    TaskReplace(rp.ID, DB.Name, TitleReplace(rp.Title, DB.Name), PColor(DB.Item3, 10, "Green", "Red"), Val(DB.Data), DB.Misc)
+                                    TaskReplace(rp.ID, DB.Name, TitleReplace(rp.Name, DB.Name), PColor(DB.Value, 10, "Green", "Red"), Val(DB.Data), DB.Tag)
                                 End Sub
                             )
                         End If
                     Else
-                        Me.Dispatcher.BeginInvoke(
+                        Me.Dispatcher.Invoke(
                                 DispatcherPriority.Normal,
                                 Sub()
                                     TaskReplace(rp.ID, -1, "", "", 0)
@@ -590,7 +590,7 @@ Partial Public Class MainWindow
 
     End Function
 
-    Private Sub UpdateCheckControl(Index As Integer, WH As String, ListID As Long)
+    Private Sub UpdateCheckControl(Index As Integer, Optional WH As String = "", Optional ListID As Long = 0)
         'This will check access before Updating
 
         'If user has no-designer access - undo button, and only allow Template(4) To be seen 
@@ -600,7 +600,7 @@ Partial Public Class MainWindow
 
     End Sub
 
-    Private Sub UpdateControl(Index As Integer, WH As String, ListID As Long)
+    Private Sub UpdateControl(Index As Integer, Optional WH As String = "", Optional ListID As Long = 0)
         If Tabs.Tag = 5 Then
             If SystRendBW.IsBusy Then
                 SystRendBW.CancelAsync()

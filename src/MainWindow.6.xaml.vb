@@ -197,7 +197,7 @@ Partial Public Class MainWindow
                             ' Device rows are deleted and wipes queued only when the wipe box was
                             ' ticked. Otherwise the playunit rows stay in place.
                             If UList.Count > 0 AndAlso Application.Current.Properties("ListCheck") = "YES" Then
-                                For Each Device In UList
+                                For Each Device As String In UList
                                     DBExecute("DELETE FROM playunit WHERE DeviceID='" & Globals.DBs(Device) & "'", "")
                                     ' Each wipe is queued as a MOD row in mods, against the PID
                                     ' returned by GetRendPID.

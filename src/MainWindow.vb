@@ -12,19 +12,6 @@ Partial Public Class MainWindow
 
     Private DragM As Point
     Private CheckChangesTxt As String
-    Private DigiSignSel As Object
-    Private DigiSignSelInd As Long
-    Private DigiDisable As Boolean
-    Private DigitalA As Boolean
-
-    Friend WithEvents SelCust As System.Windows.Controls.ComboBox
-    Friend WithEvents SelPlay As System.Windows.Controls.ComboBox
-    Friend WithEvents Tabs As System.Windows.Controls.TabControl
-    Friend WithEvents DigiList As System.Windows.Controls.ListBox
-    Friend WithEvents DigiName As System.Windows.Controls.TextBox
-    Friend WithEvents DigiSignList As System.Windows.Controls.ListBox
-    Friend WithEvents DigiCID As System.Windows.Controls.ComboBox
-    Friend WithEvents STLog As System.Windows.Controls.TextBlock
 
     Private Sub DigiSiteUpdate_Click(sender As Object, e As RoutedEventArgs) Handles DigiSiteUpdate.Click
         Dim ListD As New List(Of ListClass)

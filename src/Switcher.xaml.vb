@@ -51,6 +51,8 @@ Partial Public Class SlideShow
 
     Public Sub Add(ByVal Value As Object)
         SlideCanvas.Children.Add(Value)
+        ' The storyboard finds its targets by name in this control's name scope.
+        If FindName(Value.Name) Is Nothing Then RegisterName(Value.Name, Value)
     End Sub
 
     Public ReadOnly Property Children() As System.Windows.Controls.UIElementCollection
@@ -61,6 +63,7 @@ Partial Public Class SlideShow
 
     Public Sub Clear()
         For Each c As Object In SlideCanvas.Children
+            If FindName(c.Name) IsNot Nothing Then UnregisterName(c.Name)
             Select Case c.GetType.ToString
                 Case "System.Windows.Controls.Image"
                     c.Source = Nothing
@@ -104,7 +107,8 @@ Partial Public Class SlideShow
 
     Public Property Stretch As System.Windows.Media.Stretch
         Get
-            Stretch = sStretch
+            ' sStretch holds a name ("Fill") or, once set, the value's number.
+            Stretch = [Enum].Parse(GetType(System.Windows.Media.Stretch), sStretch)
         End Get
         Set(ByVal value As System.Windows.Media.Stretch)
             sStretch = value
@@ -167,6 +171,18 @@ Partial Public Class SlideShow
         ' calls above depend on that the next time this runs.
         SB.Begin(Me, True)
     End Sub
+
+    ''' <summary>
+    ''' The timeline that plays a video child in its slot, from BeginSeconds for Seconds, targeted by
+    ''' name like the transitions.
+    ''' </summary>
+    Private Function DoVideoMTL(ByVal Element As Object, ByVal BeginSeconds As Integer, ByVal Seconds As Integer) As MediaTimeline
+        Dim vmt As New MediaTimeline(CType(Element.Source, System.Uri))
+        vmt.BeginTime = System.TimeSpan.FromSeconds(BeginSeconds)
+        vmt.Duration = New Duration(System.TimeSpan.FromSeconds(Seconds))
+        Storyboard.SetTargetName(vmt, Element.Name)
+        Return vmt
+    End Function
 
     ''' <summary>
     ''' Adds the exit animation for the named child so that it ends exactly at Seconds. The name

@@ -400,7 +400,7 @@ Xit:
     ''' <summary>
     ''' An unknown Tag is ignored, and no bar is created.
     ''' </summary>
-    Private Sub STComboUpdate(Tag As String, Value As Long, Max As Long, Txt As String, Optional ErrLog As String = "", Optional IsError As Boolean = False)
+    Private Sub STComboUpdate(Tag As String, Value As Long, Max As Long, Optional Txt As String = "", Optional ErrLog As String = "", Optional IsError As Boolean = False)
         Dim T As TextBar
 
         T = STComboFind(Tag)

@@ -64,7 +64,6 @@ Namespace My
         ''' Helper class used to expose your WPF windows properties.
         ''' </summary>
         <Global.System.ComponentModel.EditorBrowsable(Global.System.ComponentModel.EditorBrowsableState.Never)>
-        <Global.Microsoft.VisualBasic.MyGroupCollection("System.Windows.Window", "Create__Instance__", "Dispose__Instance__", "My.MyWpfExtenstionModule.Windows")>
         Friend NotInheritable Class MyWindows
             ''' <summary>
             ''' ThreadStatic fields get no per-thread initializer, so the table starts as Nothing on
