@@ -376,17 +376,3 @@ Module Globals
         End Try
     End Function
 End Module
-
-''' <summary>
-''' The Win32 structure that MainWindow's WNetAddConnection2 Declare takes (fields in its order).
-''' </summary>
-Public Structure NETRESOURCE
-    Public dwScope As Integer
-    Public dwType As Integer
-    Public dwDisplayType As Integer
-    Public dwUsage As Integer
-    Public lpLocalName As String
-    Public lpRemoteName As String
-    Public lpComment As String
-    Public lpProvider As String
-End Structure

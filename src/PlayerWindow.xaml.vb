@@ -5,8 +5,8 @@
 ''' loader in MainWindow (Preview region, MainWindow.52.xaml.vb). Escape closes it.
 ''' </summary>
 Public Class PlayerWindow
-    ' Late bound, as the designer's members are reached on the running main window.
-    ReadOnly Main As Object = Application.Current.MainWindow
+    ' The designer's members are reached on the running main window.
+    ReadOnly Main As MainWindow = Application.Current.MainWindow
 
     Public Sub New()
         InitializeComponent()
