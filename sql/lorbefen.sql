@@ -308,13 +308,13 @@ CREATE TABLE log (
 );
 
 -- Settings: Type 'TCText' = the terms and conditions (RTF), Type 'TCCID' = a company's
--- acceptance, Value "<CID>|<UserName>|<Company>|<Name>|<Title>".
+-- acceptance, Value "<CID>|<UserName>|<Company>|<Name>|<Title>", confirmed when the log-in inserts it.
 CREATE TABLE system (
   Type VARCHAR(50) NOT NULL DEFAULT '',
   Value LONGTEXT NULL,
   Version VARCHAR(50) NULL,
   Updated DATETIME NULL,
-  Confirmed TINYINT NOT NULL DEFAULT 0
+  Confirmed TINYINT NOT NULL DEFAULT 1
 );
 
 -- Preview files on the server, written by other programs (FLLastWrite = yyyyMMddHHmmss).
