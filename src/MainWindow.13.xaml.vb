@@ -215,7 +215,7 @@ Partial Public Class MainWindow
                             OBJ.StrokeThickness = DR.GetDouble(26)
                         End If
                         If InStr(DT, "Group") > 0 Then
-                            OBJ = DoGroup(DT, DR.GetInt32(4), DR.GetInt32(5), DR.GetInt32(6), DR.GetInt32(7), DR.GetInt32(8))
+                            OBJ = DoGroup(DT, DR.GetInt32(4), DR.GetInt32(5), DR.GetInt32(6), DR.GetInt32(7), DR.GetDouble(8))
                             OBJ.Background = DBSetBrush(DR.GetString(10), DT, "Background")
                             Itm.Mirror = DR.GetInt16(19)
                         End If

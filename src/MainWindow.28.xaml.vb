@@ -45,7 +45,7 @@ Partial Public Class MainWindow
             Select Case SystTaskCount
                 Case 0
                     SystRendLabel.Content = "None in list, "
-                Case 1 To SystPreviewLimit
+                Case 1 To SystTaskLogLimit
                     SystRendLabel.Content = SystTaskCount & " in list, "
                 Case Else
                     SystRendLabel.Content = SystTaskCount & " in list, " & SystTaskLogLimit & " shown, "

@@ -71,6 +71,7 @@ Partial Public Class MainWindow
         StyleName.VerticalAlignment = VerticalAlignment.Top
         StyleName.Opacity = Opacity
         SwitcherAdd(StyleName, Files, Width, Height)
+        StyleName.Source = Files
         Return StyleName
     End Function
 
