@@ -3,7 +3,7 @@ Imports DotRas
 Imports System.Collections.ObjectModel
 
 Module Globals
-    Public ReadOnly MainDB As String = "172.16.0.200"
+    Public ReadOnly MainDB As String = My.Settings.MainDB
     Public ReadOnly MainDBPart As String = "172.16.0."
     Public ReadOnly MainDBUser As String = "172.16.10."
     Public ReadOnly LocalResourcePrefix As String = "LR$"
