@@ -91,7 +91,7 @@ Partial Public Class MainWindow
             TEMPCB.StrokeThickness = ObjEff.BorderThickness
         End If
         If InStr(NItem.Type, "Switcher") > 0 Then
-            TEMPCB = DoPicture(NItem.Type, ObjEff.Left, ObjEff.Top, ObjEff.Width, ObjEff.Height, ObjEff.Opaque, ObjEff.Source.ToString())
+            TEMPCB = DoSwitcher(NItem.Type, ObjEff.Left, ObjEff.Top, ObjEff.Width, ObjEff.Height, ObjEff.Opaque, ObjEff.Source.ToString())
             TEMPCB.Transition = ObjEff.Direction
             TEMPCB.Seconds = ObjEff.Seconds
             NItem.Source = ObjEff.Source
@@ -128,7 +128,7 @@ Partial Public Class MainWindow
     Private Function TempGetNN(OType As String) As String
         Dim V = TempGetTxt(OType)
         Dim I As Long = 0
-        Dim QN = From M In TONN Where M.Substring(0, V.Length) = V
+        Dim QN = From M In TONN Where M.StartsWith(V, StringComparison.Ordinal)
         For Each T In QN
             If Val(T.Substring(V.Length)) > I Then
                 I = Val(T.Substring(V.Length))

@@ -212,7 +212,7 @@ Partial Public Class MainWindow
                 End If
 
                 'Set Up Render
-                ProdEnable(IsUsingRender(GetID(SelCust.SelectedItem)))
+                ProdEnable(GetID(SelCust.SelectedItem))
                 STComboUpdate("LOGIN", 80, 100)
 
                 'Run any Version Updates

@@ -399,7 +399,7 @@ Partial Public Class MainWindow
     End Function
     Private Sub DoST(STControl As String, ByVal Txt As String)
         Select Case STControl
-            Case "Log"
+            Case "Log", "STLog"
                 ' Off the UI thread the update is queued with BeginInvoke, so the caller does not
                 ' wait. Unknown control names are ignored.
                 If STLog.Dispatcher.CheckAccess Then

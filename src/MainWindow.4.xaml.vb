@@ -246,7 +246,7 @@ Partial Public Class MainWindow
                 UpdateControl(Tabs.SelectedIndex, , SelCust.Tag)
                 If UCID = 1 Then FillList("SelPlay", , -1)
                 EnableDigiSche(Val(SelPlay.SelectedItem.Type))
-                ProdEnable(IsUsingRender(GetID(SelCust.SelectedItem)))
+                ProdEnable(GetID(SelCust.SelectedItem))
             End If
         End If
     End Sub
@@ -262,7 +262,7 @@ Partial Public Class MainWindow
             If SelPlay.SelectedIndex > 0 And UCID = 1 Then
                 SelPlay.SelectedIndex = 0
                 SelPlayCheck(SelPlay.SelectedItem.ID, Val(SelPlay.SelectedItem.Type), SelPlay.SelectedItem.Data, SelPlay.SelectedItem.Value)
-                ProdEnable(IsUsingRender(GetID(SelCust.SelectedItem)))
+                ProdEnable(GetID(SelCust.SelectedItem))
             End If
         End If
     End Sub
@@ -271,7 +271,7 @@ Partial Public Class MainWindow
         If CancelSelect = False Then
             If SelPlay.SelectedItem IsNot Nothing Then
                 SelPlayCheck(SelPlay.SelectedItem.ID, Val(SelPlay.SelectedItem.Type), SelPlay.SelectedItem.Data, SelPlay.SelectedItem.Value)
-                ProdEnable(IsUsingRender(GetID(SelCust.SelectedItem)))
+                ProdEnable(GetID(SelCust.SelectedItem))
             End If
         End If
     End Sub
@@ -346,7 +346,7 @@ Partial Public Class MainWindow
     Private Sub SelPlayEnd()
         Mouse.OverrideCursor = Nothing
         IsEnabled = True
-        If InStr(STDB.Text, " not ") = 0 Then
+        If InStr(STDB.Text, " Not ") = 0 Then
             SelPlay.Tag = SelPlay.SelectedIndex
 
             My.Settings.LastHost = SelPlay.SelectedItem.Data

@@ -128,11 +128,11 @@ Partial Public Class MainWindow
                 Dim DB As MySqlDataReader = DBRead("SELECT DID,Name FROM digital WHERE CID=" & CID_ID & " AND Name='" & Globals.DBs(DigiName.Text) & "'")
                 If DB Is Nothing Then
                     If DBExecute("INSERT INTO digital (Name,CID) VALUES ('" & Globals.DBs(DigiName.Text) & "'," & CID_ID & ");", "") Then
-                        ' LID keeps the new presentation's ID for the save and for the DIGI Item
-                        ' queued below.
+                        ' LID keeps the new presentation's ID for the save, the reselection and
+                        ' the DIGI Item queued below.
                         Dim LID As Long = Globals.DBLID
                         DigiListSave(LID)
-                        DigiListFillList(Globals.DBLID)
+                        DigiListFillList(LID)
                         DigiApp.Tag = "EDIT"
                         STLog.Text = "New Presentation added"
                         DigitalA = False
