@@ -12,12 +12,14 @@ Partial Public Class MainWindow
     ''' <summary>
     ''' Writes one object as the tempobject row and its effect as the tempeffect row that
     ''' TempLoadDBObject reads back, column for column. An ID of -1 (or none) adds the rows and keeps
-    ''' the new OID and EID on OC; otherwise the object's own rows are updated. Every row is stamped
+    ''' the new OID and EID on OC; otherwise the object's own rows are updated. Under
+    ''' TempSaveDBOverride (the copy to the main database) both rows are always added and OC keeps
+    ''' the IDs of the database it was loaded from. Every row is stamped
     ''' with DTxt, so TempSaveDBDelete keeps it. A failure adds one to the error count in STLog.
     ''' </summary>
     Private Sub TempSaveDBObject(C As Object, OC As ObjectControl, TID As Long, DTxt As String, Num As Long) 'Saves one object and its effect
         Try
-            Dim DT As String = OC.Type, IsNew As Boolean = OC.ID <= 0
+            Dim DT As String = OC.Type, IsNew As Boolean = OC.ID <= 0 Or TempSaveDBOverride
             Dim tBack As String = "", tFore As String = "", tBorder As String = "", tSource As String = ""
             Dim tFont As String = "", tSize As Double = 0, tStyle As String = "", tWeight As String = ""
             Dim tSide As Long = 0, tInner As Double = OC.Mirror, tBoxRX As Double = 0, tBoxRY As Double = 0
@@ -121,14 +123,15 @@ Partial Public Class MainWindow
                 STLog.Text = Val(STLog.Text) + 1
                 Exit Sub
             End If
-            If IsNew Then OC.ID = Globals.DBLID
+            Dim OID As Long = If(IsNew, Globals.DBLID, OC.ID)
+            If IsNew And Not TempSaveDBOverride Then OC.ID = OID
 
             ' One effect row per object, "None" included: the loader joins on it.
             Dim IsNewE As Boolean = IsNew Or OC.EID <= 0
             CMD = New MySqlCommand
             If IsNewE Then CMD.CommandText = "INSERT INTO tempeffect SET " Else CMD.CommandText = "UPDATE tempeffect SET "
             TempSaveDBSet(CMD, "TID", TID)
-            TempSaveDBSet(CMD, "OID", OC.ID)
+            TempSaveDBSet(CMD, "OID", OID)
             TempSaveDBSet(CMD, "Type", OC.EffectType)
             TempSaveDBSet(CMD, "Delay", OC.EffectDelay)
             TempSaveDBSet(CMD, "Duration", OC.EffectDuration)
@@ -144,12 +147,12 @@ Partial Public Class MainWindow
             End If
             If TempSaveDBExecute(CMD) = 0 Then
                 STLog.Text = Val(STLog.Text) + 1
-            ElseIf IsNewE Then
+            ElseIf IsNewE And Not TempSaveDBOverride Then
                 OC.EID = Globals.DBLID
             End If
 
             ' Group members live in the sub-template named after this row's OID.
-            If InStr(DT, "Group") > 0 Then TempSaveDBGroup(C, OC.ID, DTxt, TID)
+            If InStr(DT, "Group") > 0 Then TempSaveDBGroup(C, OID, DTxt, TID)
             If FontTxt <> "" Then FontsCheck(FontTxt, FontRTF)
         Catch ex As Exception
             LogIt("Template " & TempName.Text & " Object " & OC.ObjName & " failed to save with " & ex.Message)
@@ -397,7 +400,11 @@ Partial Public Class MainWindow
     End Sub
 
     Private Sub SystUpdate()
-        ' Opening the System tab starts the render-task monitor; leaving it cancels it.
+        ' Opening the System tab starts the render-task monitor; leaving it cancels it. UpdateControl
+        ' also cancels a running monitor when the tab is opened again: that one ends first.
+        Do While SystRendBW.IsBusy And SystRendBW.CancellationPending
+            Globals.DoEvents()
+        Loop
         SystRendTaskRefresh_Click(Nothing, Nothing)
     End Sub
 
@@ -415,7 +422,8 @@ Partial Public Class MainWindow
     ''' <summary>
     ''' Updates the status-bar entry "RP" &amp; ID of a queued command with its title, colour,
     ''' percentage and log (a log marks it as an error, so it stays listed); a Value of -1 means
-    ''' the command is done and its entry goes.
+    ''' the command is done and its entry goes. On the main database Value is mods.Pect, the
+    ''' percentage that the receiving machine writes, and the bar follows it; otherwise Pect.
     ''' </summary>
     Private Sub TaskReplace(ID As Long, Value As Object, Title As String, Colour As String, Pect As Double, Optional ErrLog As String = "")
         Dim Tag As String = "RP" & ID
@@ -426,6 +434,7 @@ Partial Public Class MainWindow
             If T Is Nothing Then Exit Sub
             T.Foreground = New BrushConverter().ConvertFromString(Colour)
             If STCombo.Tag = Tag Then STCombo.Foreground = T.Foreground
+            If IsNumeric(Value) Then Pect = Val(Value)
             STComboUpdate(Tag, Pect, 100, Title, ErrLog, ErrLog <> "")
         End If
     End Sub
