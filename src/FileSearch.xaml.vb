@@ -49,6 +49,13 @@ Public Class FileSearchWindow
                     VideoFolders.Add(IDir.Name)
                     ' add only if Video file
                     CustAddFiles("Video", IDir, Globals.VideoFilters)
+
+                Case "Switcher"
+                    ' A Switcher shows both images and videos
+                    ImageFolders.Add(IDir.Name)
+                    CustAddFiles("Image", IDir, Globals.ImageFilters)
+                    VideoFolders.Add(IDir.Name)
+                    CustAddFiles("Video", IDir, Globals.VideoFilters)
             End Select
         End If
 
@@ -69,10 +76,21 @@ Public Class FileSearchWindow
                 For Each S As String In VideoFolders
                     FolderList.Items.Add(S)
                 Next
+
+            Case "Switcher"
+                Image.Visibility = Visibility.Visible
+                Image.Source = Nothing
+                Video.Visibility = Visibility.Hidden
+                ' Several content files can be chosen, in the order they are picked
+                FileList.SelectionMode = SelectionMode.Extended
+                For Each S As String In ImageFolders.Union(VideoFolders)
+                    FolderList.Items.Add(S)
+                Next
         End Select
 
-        ' Select existing folder and file in Designer/Player
-        IFile = New FileInfo(IPath & Mid(Application.Current.Properties("FileName"), InStr(Application.Current.Properties("FileName"), Globals.LocalResourcePrefix) + 3))
+        ' Select existing folder and file in Designer/Player (a Switcher's first file)
+        Dim SFile As String = Split(Application.Current.Properties("FileName"), "|")(0)
+        IFile = New FileInfo(IPath & Mid(SFile, InStr(SFile, Globals.LocalResourcePrefix) + 3))
         If IFile.Exists Then
             FolderList.SelectedIndex = -1
 
@@ -184,6 +202,14 @@ Public Class FileSearchWindow
                             If LC.Name = FileList.Tag Then FileListSelected = LC
                         End If
                     Next
+
+                Case "Switcher"
+                    For Each LC In ImageFiles.Concat(VideoFiles)
+                        If LC.Data = FolderList.SelectedItem.ToString Then
+                            FileList.Items.Add(LC)
+                            If LC.Name = FileList.Tag Then FileListSelected = LC
+                        End If
+                    Next
             End Select
 
             If Not FileListSelected Is Nothing Then
@@ -196,24 +222,34 @@ Public Class FileSearchWindow
 
     Private Sub FileList_SelectionChanged(sender As Object, e As SelectionChangedEventArgs) Handles FileList.SelectionChanged
         If Not FileList.SelectedItem Is Nothing Then
-            ShowPreview()
+            ' With several files chosen, the one just picked is shown
+            ShowPreview(If(e.AddedItems.Count > 0, e.AddedItems(0), FileList.SelectedItem))
         End If
 
     End Sub
 
-    Private Sub ShowPreview()
+    Private Sub ShowPreview(Item As ListClass)
         Status.Text = ""
-        Selected.Text = FileList.SelectedItem.ToString
-        Selected.Tag = FileList.SelectedItem.Data
+        Selected.Text = Item.ToString
+        Selected.Tag = Item.Data
 
         Dim fu As Uri = Nothing
         If [Select].Tag = "LOCAL" Then
             fu = New Uri(Selected.Tag)
         Else
-            fu = DoUri(Selected.Tag & "\" & FileList.SelectedItem.ToString)
+            fu = DoUri(Selected.Tag & "\" & Item.ToString)
         End If
 
-        Select Case Filters
+        ' A Switcher's file is shown as the image or the video it is
+        Dim Kind As String = Filters
+        If Filters = "Switcher" Then
+            If FindExt(Item.ToString, Globals.VideoFilters) Then Kind = "Video" Else Kind = "Image"
+            DeleteTemp()
+            Image.Visibility = If(Kind = "Image", Visibility.Visible, Visibility.Hidden)
+            Video.Visibility = If(Kind = "Video", Visibility.Visible, Visibility.Hidden)
+        End If
+
+        Select Case Kind
             Case "Image"
 
                 Try
@@ -236,7 +272,7 @@ Public Class FileSearchWindow
                 End Try
 
         End Select
-        If [Select].Tag = "LOCAL" And Filters = "Image" Then
+        If [Select].Tag = "LOCAL" And Kind = "Image" Then
             If LocalFile.Tag = 1 And LocalFile.Visibility = Visibility.Visible Then
                 Warning.Visibility = Visibility.Visible
             End If
@@ -330,6 +366,14 @@ Public Class FileSearchWindow
 
         If CloseOK Then
             Application.Current.Properties("FileName") = IPath & "\" & Selected.Tag & "\" & vf
+            If Filters = "Switcher" And [Select].Tag <> "LOCAL" Then
+                ' Each chosen file's path as for a single one, joined by "|"
+                Dim SF As New List(Of String)
+                For Each LC As ListClass In FileList.SelectedItems
+                    SF.Add(IPath & "\" & LC.Data & "\" & LC.Name)
+                Next
+                Application.Current.Properties("FileName") = String.Join("|", SF)
+            End If
             Image.Source = Nothing
             DeleteTemp()
             Video.Source = Nothing
@@ -380,6 +424,8 @@ Public Class FileSearchWindow
                         CustFile = ImageFiles.FindAll(Function(LName) LName.Name.Contains(FName))
                     Case "Video"
                         CustFile = VideoFiles.FindAll(Function(LName) LName.Name.Contains(FName))
+                    Case "Switcher"
+                        CustFile = ImageFiles.Concat(VideoFiles).Where(Function(LName) LName.Name.Contains(FName)).ToList
                 End Select
 
                 For Each LC In CustFile
@@ -406,6 +452,8 @@ Public Class FileSearchWindow
                 ofile.Filter = "Image files (bmp/jpg/gif/png/tiff)|*.BMP;*.GIF;*.GIFF;*.JPG;*.JPEG;*.PNG;*.TIFF"
             Case "Video"
                 ofile.Filter = "Video files (avi/mov/mpg/mp4/wmv)|*.AVI;*.MOV;*.MPG;*.MPEG;*.MP4;*.WMV"
+            Case "Switcher"
+                ofile.Filter = "Image and video files|*.BMP;*.GIF;*.GIFF;*.JPG;*.JPEG;*.PNG;*.TIFF;*.AVI;*.MOV;*.MPG;*.MPEG;*.MP4;*.WMV"
         End Select
 
         ofile.ShowDialog()

@@ -43,7 +43,10 @@ Partial Public Class MainWindow
                     If FN = "" Then
                         Exit Sub
                     Else
+                        ' The new files take the place of the old ones, as DoSwitcher builds them.
+                        CurrentSelection.Clear()
                         SwitcherAdd(CurrentSelection, FN, CurrentSelection.Width, CurrentSelection.Height)
+                        CurrentSelection.Source = FN
                     End If
                     TempObject.SelectedItem.Source = FN
 
