@@ -601,7 +601,8 @@ Partial Public Class MainWindow
     End Sub
 
     Private Sub UpdateControl(Index As Integer, Optional WH As String = "", Optional ListID As Long = 0)
-        If Tabs.Tag = 5 Then
+        ' Leaving the System tab stops its render monitor; opening it again only refreshes it.
+        If Tabs.Tag = 5 And Index <> 5 Then
             If SystRendBW.IsBusy Then
                 SystRendBW.CancelAsync()
             End If

@@ -400,11 +400,7 @@ Partial Public Class MainWindow
     End Sub
 
     Private Sub SystUpdate()
-        ' Opening the System tab starts the render-task monitor; leaving it cancels it. UpdateControl
-        ' also cancels a running monitor when the tab is opened again: that one ends first.
-        Do While SystRendBW.IsBusy And SystRendBW.CancellationPending
-            Globals.DoEvents()
-        Loop
+        ' Opening the System tab starts the render-task monitor; leaving it cancels it.
         SystRendTaskRefresh_Click(Nothing, Nothing)
     End Sub
 
