@@ -603,11 +603,11 @@ Public Class ColourPickerControl
     End Sub
     Private Sub ImageX_UpdateValue() Handles ImageX.UpdateValue
         ' Tile counts affect the brush only when tiling is on.
-        If ImageTi = Media.TileMode.None Then Exit Sub
+        If CancelUpdate OrElse ImageTi = Media.TileMode.None Then Exit Sub
         ImageColSet(True)
     End Sub
     Private Sub ImageY_UpdateValue() Handles ImageY.UpdateValue
-        If ImageTi = Media.TileMode.None Then Exit Sub
+        If CancelUpdate OrElse ImageTi = Media.TileMode.None Then Exit Sub
         ImageColSet(True)
     End Sub
     Private Sub ImageFile_Click(sender As Object, e As System.Windows.RoutedEventArgs) Handles ImageFile.Click
