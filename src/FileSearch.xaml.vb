@@ -124,10 +124,12 @@ Public Class FileSearchWindow
 
         ' Check if contents file exists
         If CF.Exists Then
-            Dim rs As New StreamReader(CF.FullName)
+            Using rs As New StreamReader(CF.FullName)
 
             Do
                 Dim ln As String = rs.ReadLine()
+                If ln Is Nothing Then Exit Do
+                If ln.Length < 37 Then Continue Do
 
                 FLine = ln.Substring(36).Split("\") ' Subs folder\filename
                 If FindExt(FLine(1), Globals.ImageFilters) Then
@@ -144,6 +146,7 @@ Public Class FileSearchWindow
                 If rs.EndOfStream Then Exit Do
             Loop
             rs.Close()
+            End Using
 
         Else
             MsgBox("Cannot connect to file storage!" & vbCrLf & "Please try again later.", MsgBoxStyle.Critical, "Error!")
@@ -167,7 +170,7 @@ Public Class FileSearchWindow
         Dim FList = FD.GetFiles()
 
         For Each FFile As FileInfo In FList
-            If InStr(FilterExt, FFile.Extension.ToUpper) > 0 Then
+            If FFile.Extension <> "" AndAlso InStr(FilterExt, FFile.Extension.ToUpper) > 0 Then
                 Select Case FType
                     Case "Image"
                         ImageFiles.Add(New ListClass(FFile.Name, FD.Name, FFile.Length))
@@ -419,6 +422,7 @@ Public Class FileSearchWindow
                 Dim CustFile As New List(Of ListClass)
                 FileList.Items.Clear()
                 FolderList.SelectedIndex = -1
+                [Select].Tag = "" ' Set FileName switch to library
                 Select Case Filters
                     Case "Image"
                         CustFile = ImageFiles.FindAll(Function(LName) LName.Name.Contains(FName))
@@ -622,7 +626,7 @@ Public Class FileSearchWindow
 
             Dim DS As CryptoStream = New CryptoStream(FStream, objDESalg.CreateDecryptor, CryptoStreamMode.Read)
             Dim fn As String = TempPath & "\" & Path.GetRandomFileName & SrcInfo.Extension
-            Dim FSO As FileStream = New FileStream(fn, System.IO.FileMode.Create)
+            Using FSO As FileStream = New FileStream(fn, System.IO.FileMode.Create)
 
             Dim b As Integer
 
@@ -630,6 +634,7 @@ Public Class FileSearchWindow
                 FSO.WriteByte(b)
             End While
             FSO.Close()
+            End Using
             DS.Close()
 
             ' Clear all streams as we no longer access crypto file
