@@ -120,6 +120,7 @@ Module Globals
     Function DBCheck(ChkTxt As String) As Boolean
         'Check to see whether there is any single quotes left in the string
         'Left over single quotes indicate there is another single quote within the variable containing data
+        ChkTxt = Replace(ChkTxt, "\\", "")
         ChkTxt = Replace(ChkTxt, "\'", "")
         If ((ChkTxt.Length - Replace(ChkTxt, "'", "").Length) Mod 2 = 0) Then
             DBCheck = True
@@ -139,7 +140,7 @@ Module Globals
 
     Function DBIsNull(CheckNull As Object) As Boolean
 
-        If CheckNull = Microsoft.VisualBasic.VariantType.Null Then
+        If IsDBNull(CheckNull) Then
             DBIsNull = True
         Else
             DBIsNull = False
@@ -248,9 +249,9 @@ Module Globals
     Function DBs(STxt As String) As String
         'Handles setting up MySQL to receive the text as a string.
         STxt = Replace(STxt, "\", "\\")
+        ' % stays escaped: the Terms and Conditions text keeps its placeholders stored as \%\%NAME\%\%.
         STxt = Replace(STxt, "%", "\%")
         STxt = Replace(STxt, """", "\""")
-        STxt = Replace(STxt, "_", "\_")
         DBs = Replace(STxt, "'", "\'")
     End Function
 
@@ -345,14 +346,16 @@ Module Globals
                 connection.HangUp()
             Next
         Catch ex As Exception
+        Finally
             pbk.Dispose()
         End Try
     End Sub
 
     Sub VPNChange()
-        Dim pbk As New RasPhoneBook()
-        pbk.Open(PBPath)
-        pbk.Entries("LorbeFen").UpdateCredentials(RasPreSharedKey.Client, PreSharedKey)
+        Using pbk As New RasPhoneBook()
+            pbk.Open(PBPath)
+            pbk.Entries("LorbeFen").UpdateCredentials(RasPreSharedKey.Client, PreSharedKey)
+        End Using
     End Sub
 
     Function VPNOpen(VPNTxt As String) As String
