@@ -146,6 +146,7 @@ Public Class ImportExport
 
   Private Sub IBGW_Work(sender As Object, e As DoWorkEventArgs)
     Dim Reader As New StreamReader(e.Argument.ToString)
+    Try
     With New CsvReader(Reader)
       ' This clears every table, the Product table included. TBGW_Complete reloads products only
       ' when something was added or updated.
@@ -181,20 +182,31 @@ Public Class ImportExport
         With .ReadDataRecord
           Dim dr As DataRow = dt.NewRow()
           For i As Integer = 0 To dt.Columns.Count - 1
-            dr(i) = .Item(i)
+            If i < .Count Then dr(i) = .Item(i) Else dr(i) = ""
           Next
           dt.Rows.Add(dr)
         End With
       End While
       .Close()
     End With
-    Reader.Close()
+    Finally
+      Reader.Close()
+    End Try
   End Sub
   ''' <summary>
-  ''' Also called directly with Nothing arguments from LoadProducts, so it must not use sender or e.
+  ''' Also called directly with Nothing arguments from LoadProducts, so sender and e may be Nothing.
   ''' </summary>
   Private Sub IBGW_Complete(sender As Object, e As RunWorkerCompletedEventArgs)
     DoEvents()
+    If e IsNot Nothing AndAlso e.Error IsNot Nothing Then
+      ImportGrid.Children.Clear()
+      ImportGrid.ColumnDefinitions.Clear()
+      ImportGrid.RowDefinitions.Clear()
+      Status.Text = "Import failed: " & e.Error.Message
+      DisableControls(True)
+      Transfer.IsEnabled = False
+      Exit Sub
+    End If
     Dim dt As DataTable = DS.Tables("Import")
     ' The leading "|" lets Contains match whole names from the start. Substring(1) drops it when
     ' no "*" entry is put in front.
@@ -300,7 +312,7 @@ Public Class ImportExport
               HeaderErr += "Headers with a * will not be Transferred!" + vbCrLf
             End If
           End If
-          If AllHeader.Contains(.SelectedItem.ToString()) = False Then
+          If (AllHeader + "|").Contains("|" + .SelectedItem.ToString() + "|") = False Then
             AllHeader += "|" + .SelectedItem.ToString()
           Else
             AllError += ", " + .SelectedItem.ToString()
@@ -351,8 +363,8 @@ Public Class ImportExport
     Dim ImpFields As List(Of ListClass) = CType(e.Argument, List(Of ListClass))
     Dim GroupID, OrderID, PDID As Long
     Dim PercIncTot As Double = 0
-    ' Percent of progress per row, spread over rows-1. For example, 5 rows gives 25 per row.
-    Dim PercIncStep As Double = (100 / (DS.Tables("Import").Rows.Count - 1))
+    ' Percent of progress per row, spread over rows-1 (at least 1). For example, 5 rows gives 25 per row.
+    Dim PercIncStep As Double = (100 / Math.Max(DS.Tables("Import").Rows.Count - 1, 1))
     Dim ProductNames = ""
     Dim ProductValues As String
     Dim PriceNames = ""
@@ -384,17 +396,18 @@ Public Class ImportExport
     For Each Row As DataRow In DS.Tables("Import").Rows
       PDID = 0
       Dim IsCUP As String = ""
-      ' The group is looked up again only when the value changes from the previous row. With no
+      ' The group is looked up for the first row and again only when the value changes from the
+      ' previous row. With no
       ' Order column, the order restarts at 0 for each new group, so rows of one group should be
       ' kept together, as the export writes them. An empty group cell becomes "Unknown".
-      If IsGroup > -1 AndAlso Row.Item(IsGroup) <> GroupName Then
+      If IsGroup > -1 AndAlso (GroupID = 0 OrElse Row.Item(IsGroup) <> GroupName) Then
         GroupName = Mid(Row.Item(IsGroup).ToString(), 1, 300)
         If GroupName.Length = 0 Then GroupName = "Unknown"
         GroupID = FindAddGroup(GroupName)
         If IsOrder = -1 Then OrderID = 0
       End If
       ' A mapped Order value replaces the running count that is advanced after each row.
-      If IsOrder > -1 Then OrderID = Row.Item(IsOrder)
+      If IsOrder > -1 AndAlso Row.Item(IsOrder).ToString().Length > 0 Then OrderID = Row.Item(IsOrder)
       If IsCUPID > -1 Then
         IsCUP = Mid(CStr(Row(IsCUPID)), 1, 300)
         If IsCUP.Length > 0 Then
@@ -435,7 +448,7 @@ Public Class ImportExport
             Next
             ' When both the product and its Default price match, PDID becomes -1 and the row is
             ' counted as unchanged.
-            If Globals.DBReturnStrDo("SELECT CONCAT(PGID,PDOrder" + ProductNames + ") FROM product WHERE PDID=" & PDID) = PDCheck AndAlso Globals.DBReturnStrDo("SELECT CONCAT(" + PriceNames.Substring(1) + ") FROM productprice WHERE PPBCName='Default' AND PDID=" + CStr(PDID)) = PPCheck Then PDID = -1
+            If Globals.DBReturnStrDo("SELECT CONCAT(PGID,PDOrder" + ProductNames + ") FROM product WHERE PDID=" & PDID) = PDCheck AndAlso (PriceNames.Length = 0 OrElse Globals.DBReturnStrDo("SELECT CONCAT(" + PriceNames.Substring(1) + ") FROM productprice WHERE PPBCName='Default' AND PDID=" + CStr(PDID)) = PPCheck) Then PDID = -1
           End If
         End If
       End If
@@ -504,8 +517,8 @@ Public Class ImportExport
           ' PDCUPID.
           If IsCUP.Length > 0 Then ProductValues += ",PDCUPID='" + Globals.DBs(IsCUP) + "'"
           If Globals.DBExecuteDo("UPDATE product SET " + ProductValues + " WHERE PDID=" + CStr(PDID) + ";") > -1 Then
-            If Globals.DBExecuteDo("UPDATE productprice SET " + PriceValues.Substring(1) + " WHERE PPBCName='Default' AND PDID=" + CStr(PDID) + ";") > -1 Then
-              If Not PGIDUpdate.Contains("|" & GroupID) Then PGIDUpdate &= "|" & GroupID
+            If PriceValues.Length = 0 OrElse Globals.DBExecuteDo("UPDATE productprice SET " + PriceValues.Substring(1) + " WHERE PPBCName='Default' AND PDID=" + CStr(PDID) + ";") > -1 Then
+              If Not (PGIDUpdate & "|").Contains("|" & GroupID & "|") Then PGIDUpdate &= "|" & GroupID
               ProductEdit += 1
             Else
               ProductErr += 1
@@ -547,6 +560,12 @@ Public Class ImportExport
   End Sub
   Private Sub TBGW_Complete(sender As Object, e As RunWorkerCompletedEventArgs)
     Dim Enabled As Boolean = True
+    If e.Error IsNot Nothing Then
+      Status.Text = "Transfer failed: " & e.Error.Message
+      ProgBar.Visibility = Visibility.Collapsed
+      DisableControls(True)
+      Exit Sub
+    End If
     Status.Text = "Transferred " & (ProductAdd + ProductEdit + ProductIgnore + ProductErr) & " Products, New Products " & ProductAdd & ", Updated Products " & ProductEdit & ", Products found with no changes " & ProductIgnore & ", Products not Imported " & ProductErr
     ' When nothing was processed, the import stays on screen and Transfer stays enabled, so it can
     ' be retried.
@@ -596,11 +615,13 @@ Public Class ImportExport
   Private Sub EBGW_Work(sender As Object, e As DoWorkEventArgs)
     ' ExportFile is set on the UI thread before the worker starts, and the worker only reads it.
     Dim Writer As New StreamWriter(ExportFile, False, Text.Encoding.UTF8)
+    Try
     With New CsvWriter(Writer) With {.ForceDelimit = False}
       .WriteRecord("CUPID", "Name", "Group", "Price 1", "Price 2", "Price 3", "Sold Out", "Detail", "Order")
       Dim ProductName, Price1, Price2, Price3, Detail, GroupName, CUP, SoldOut, POrder As String
       Dim Reader As MySqlDataReader = Globals.DBReadDo("SELECT product.PDID, product.CID, product.PDName, productprice.PPPrice1, productprice.PPPrice2, productprice.PPPrice3, product.PDDetail, productgroup.PGName, product.PDCUPID, product.PDSource, productprice.PPSoldOut, product.PDOrder FROM (product RIGHT JOIN productprice ON product.PDID = productprice.PDID) LEFT JOIN productgroup ON product.PGID = productgroup.PGID WHERE productprice.PPBCName='Default' AND product.CID=" & lCID & " ORDER BY PGName,PDOrder;")
       If Reader Is Nothing = False Then
+        Try
         While Reader.Read()
           ProductName = Reader.GetString(2)
           Price1 = Reader.GetString(3)
@@ -617,15 +638,23 @@ Public Class ImportExport
           POrder = CStr(Reader.GetInt32(11))
           .WriteRecord(CUP, ProductName, GroupName, Price1, Price2, Price3, SoldOut, Detail, POrder)
         End While
-        Reader.Close()
+        Finally
+          Reader.Close()
+        End Try
       End If
       Globals.DBTryClose()
       .Close()
     End With
-    Writer.Close()
+    Finally
+      Writer.Close()
+    End Try
   End Sub
   Private Sub EBGW_Complete(sender As Object, e As RunWorkerCompletedEventArgs)
-    Status.Text = "Exported Products to file called " + ExportFile
+    If e.Error IsNot Nothing Then
+      Status.Text = "Export failed: " & e.Error.Message
+    Else
+      Status.Text = "Exported Products to file called " + ExportFile
+    End If
     DisableControls(True)
   End Sub
   Private Function OpenFile() As String
