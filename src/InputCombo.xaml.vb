@@ -120,6 +120,9 @@ Public Class InputCombo
     End Sub
 
     Private Sub SelectList_SelectionChanged(sender As Object, e As SelectionChangedEventArgs) Handles SelectList.SelectionChanged
+        If SelectList.SelectedItem Is Nothing Then
+            Exit Sub
+        End If
         Select Case SelectList.SelectedItem.ToString
             Case "Allow Super User"
                 ' ValueList and UpDown sit at the same position, so each setting must hide the
