@@ -478,6 +478,7 @@ Partial Public Class MainWindow
         If TempScroll.ComputedVerticalScrollBarVisibility = Visibility.Visible Then
             TempScroll.ScrollToVerticalOffset(TempScroll.VerticalOffset - ((IsOver2.Y - IsOver.Y) * (TempZoom.Value / 100)))
         End If
+        e.Handled = True
     End Sub
 
     Private Sub TempPreview_Click(sender As Object, e As RoutedEventArgs) Handles TempPreview.Click
