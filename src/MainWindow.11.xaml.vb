@@ -133,6 +133,7 @@ Partial Public Class MainWindow
                     DoEvents()
 
                     Dim DBB As String
+                    Dim EF As String = ""
 
                     For Each C In CheckProtected
                         DBB = ""
@@ -144,7 +145,7 @@ Partial Public Class MainWindow
                             If CC <> "" Then
                                 TempCanvas.Background = DBSetBrush(BrushReplaceFile(DBB, CC), "", "Background")
                             Else
-                                EM = "Failed to copy Template Background!" & vbCrLf
+                                EF &= "Failed to copy Template Background!" & vbCrLf
                             End If
                         Else
                             Dim chk = TempCanvas.FindName(C.Type)
@@ -220,7 +221,7 @@ Partial Public Class MainWindow
                                         CC = CopyLRFile(C.Lock & "\" & C.EffectLock, ClientZF)
                                         If CC <> "" Then chk.Stroke = DBSetBrush(BrushReplaceFile(DBB, CC), chk.Name, "Stroke")
                                 End Select
-                                If CC = "" Then EM = "Failed to copy " & C.ObjName & " content file!" & vbCrLf
+                                If CC = "" Then EF &= "Failed to copy " & C.ObjName & " content file!" & vbCrLf
                             End If
                         End If
                     Next
@@ -232,7 +233,11 @@ Partial Public Class MainWindow
                     ' EI starts with " - ", which Substring(3) removes. EI is never empty here
                     ' because CheckProtected has at least one entry.
                     LogIt("Content file copy into " & ClientZF & " allowed for " & EI.Substring(3))
-                    MsgBox("Content file(s) has been copied and the Objects have been updated. A log entry has been created confirming copy!", MsgBoxStyle.Information, "Log Created!")
+                    If EF <> "" Then
+                        MsgBox(EF, MsgBoxStyle.Critical, "Cannot Copy!")
+                    Else
+                        MsgBox("Content file(s) has been copied and the Objects have been updated. A log entry has been created confirming copy!", MsgBoxStyle.Information, "Log Created!")
+                    End If
 
                 End If
 
