@@ -43,7 +43,7 @@ Partial Public Class MainWindow
                     For Each P In PID
                         ' The 48 slot columns are joined with '|' and matched against the display
                         ' ID.
-                        Update = DBRead("SELECT schedule.PID FROM schedule WHERE CONCAT_WS('|','|',T00,T01,T02,T03,T04,T05,T06,T07,T08,T09,T10,T11,T12,T13,T14,T15,T16,T17,T18,T19,T20,T21,T22,T23,T24,T25,T26,T27,T28,T29,T30,T31,T32,T33,T34,T35,T36,T37,T38,T39,T40,T41,T42,T43,T44,T45,T46,T47) Like '%|" & P & "%' GROUP BY schedule.PID;")
+                        Update = DBRead("SELECT schedule.PID FROM schedule WHERE CONCAT_WS('|','|',T00,T01,T02,T03,T04,T05,T06,T07,T08,T09,T10,T11,T12,T13,T14,T15,T16,T17,T18,T19,T20,T21,T22,T23,T24,T25,T26,T27,T28,T29,T30,T31,T32,T33,T34,T35,T36,T37,T38,T39,T40,T41,T42,T43,T44,T45,T46,T47,'') Like '%|" & P & "|%' GROUP BY schedule.PID;")
                         If Update IsNot Nothing Then
                             Do While Update.Read()
                                 Item.Add(New ListClass(TID, TempName, "", "TEMP", Update.GetInt32(0)))
