@@ -83,7 +83,7 @@ Partial Public Class MainWindow
                         UI = UI & "#" & PDI.PDID
                     End If
                 Else
-                    If PD.Filter.Contains("#" & PDI.PDID) Then
+                    If (PD.Filter & "#").Contains("#" & PDI.PDID & "#") Then
                         PDI.Visibility = Visibility.Visible
                         If UpdateControl Then FilterItemV.Add(PDI.PDID, PDI.Title, True)
                     Else
@@ -180,8 +180,8 @@ Partial Public Class MainWindow
     Private Sub TempAutoZoom_Click(sender As Object, e As RoutedEventArgs) Handles TempAutoZoom.Click
         'Ratio Viewport (TempScroll.ViewportWidth, TempScroll.ViewportHeight)
         Dim SC As Double
-        ' Fits to whichever axis has less spare room once 20 is added to the paper size.
-        If (TempScroll.ViewportWidth - (TempWidth + 20)) < (TempScroll.ViewportHeight - (TempHeight + 20)) Then
+        ' Fits to whichever axis allows the smaller scale once 20 is added to the paper size.
+        If (TempScroll.ViewportWidth / (TempWidth + 20)) < (TempScroll.ViewportHeight / (TempHeight + 20)) Then
             SC = TempScroll.ViewportWidth / TempWidth
             ' The second pass adds a 30 screen-pixel margin, turned into paper units with the
             ' first scale. For example, viewport 1000 and width 800 give 1.25, then 1000 / (800 +
@@ -317,7 +317,7 @@ Partial Public Class MainWindow
             ' Template parts are climbed a fixed number of levels (3 for Grid, 4 for StackPanel)
             ' to reach the named object. Changing the object templates' depth changes what is
             ' reached here.
-            If TypeCheck.GetType.ToString = "Microsoft.System.Windows.Themes.ListBoxChrome" Then
+            If TypeCheck.GetType.ToString = "Microsoft.Windows.Themes.ListBoxChrome" Then
                 TypeCheck = VisualTreeHelper.GetParent(TypeCheck)
             End If
             If TypeCheck.GetType.ToString = "System.Windows.Controls.Grid" Then
