@@ -122,7 +122,7 @@ Partial Public Class MainWindow
         Dim LO As ObjectControl
         Dim tmpFileName As String
 
-        TmpBrush = Brushes.White
+        TmpBrush = Brushes.Black
         Select Case TempCanvas.Background.ToString
             Case Brushes.Black.ToString, Brushes.DarkBlue.ToString, Brushes.Indigo.ToString, Brushes.MidnightBlue.ToString, Brushes.Navy.ToString
                 TmpBrush = Brushes.White
