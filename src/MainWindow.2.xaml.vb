@@ -186,6 +186,7 @@ Partial Public Class MainWindow
             If DoCloseVPN Then Globals.VPNClose() 'Close VPN connection if it was created by this Session
         Else
             e.Cancel = True
+            Return
         End If
         For Each W2 As Window In WList
             ' Each child window closes in its own Try so one failure does not stop the rest.
@@ -219,6 +220,7 @@ Partial Public Class MainWindow
         AddHandler ContListWorker.DoWork, AddressOf ContListRun  'BW, Update Content list at BDServer
         AddHandler ContListWorker.RunWorkerCompleted, AddressOf ContListEnd  'BW, Update Content list at BDServer
         AddHandler FontWorker.DoWork, AddressOf InstallFonts
+        FontWorker.WorkerSupportsCancellation = True
         ' CancelAsync, called for this worker in MainWindow_Closing, throws
         ' InvalidOperationException unless this is True.
         PlayBackWorker.WorkerSupportsCancellation = True
@@ -227,15 +229,19 @@ Partial Public Class MainWindow
         AddHandler CPBW.DoWork, AddressOf CPBW_Run    'BW to copy content from one location to another
         AddHandler CPBW.RunWorkerCompleted, AddressOf CPBW_End    'BW to copy content from one location to another
         DisplayScheduleWorker.WorkerReportsProgress = True
+        DisplayScheduleWorker.WorkerSupportsCancellation = True
         SystBW.WorkerReportsProgress = True
+        SystBW.WorkerSupportsCancellation = True
         AddHandler SystBW.DoWork, AddressOf SystBW_Run
         AddHandler SystBW.ProgressChanged, AddressOf SystBW_Change
 
         SystET.WorkerReportsProgress = True
+        SystET.WorkerSupportsCancellation = True
         AddHandler SystET.DoWork, AddressOf SystET_Run
         AddHandler SystET.ProgressChanged, AddressOf SystET_Change
         AddHandler SystET.RunWorkerCompleted, AddressOf SystET_End
 
+        UserLU.WorkerSupportsCancellation = True
         AddHandler UserLU.DoWork, AddressOf UserLU_Run
         AddHandler UserLU.RunWorkerCompleted, AddressOf UserLU_End
 
