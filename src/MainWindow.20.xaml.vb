@@ -402,8 +402,8 @@ Partial Public Class MainWindow
         FilterItemV.Clear("Filter Items ...")
         TempLoadProduct(PTemp, True, True)
         NameUpdate("Product " & SelectGroupV.SelectedItem.ToString)
-        ' The price list is filled only while it is empty. Later group changes keep the levels
-        ' already listed.
+        ' The price list is cleared and refilled with the levels of the new group.
+        SelectPriceV.Items.Clear()
         If SelectPriceV.Items.Count = 0 Then
             FillList("SelectPriceV", "WHERE PGID=" & PTemp.Group, 0)
             ' Setting SelectedIndex from code raises SelectPriceV.SelectionChanged, so
