@@ -188,14 +188,12 @@ Partial Public Class MainWindow
                         Dim ittF As Brush = Brushes.White
                         For N As Integer = 0 To 4
                             If ColNN(N).Length > 0 Then
-                                ' This finds the first occurrence of the sample anywhere in the
-                                ' plain text.
-                                Dim Index As Integer = TR.Text.IndexOf(ColNN(N))
+                                ' This finds the first occurrence of the sample inside one text
+                                ' run of the document.
+                                Dim TRK As Documents.TextRange = FindSampleRange(TR.Start, ColNN(N))
                                 Dim ITe As String = "L"
-                                If Index > -1 Then
-                                    Dim TP As TextPointer = TR.Start.GetPositionAtOffset(Index, LogicalDirection.Forward)
-                                    Dim EP As TextPointer = TR.Start.GetPositionAtOffset(Index + ColNN(N).Length, LogicalDirection.Forward)
-                                    Dim TRK As New Documents.TextRange(TP, EP)
+                                If TRK IsNot Nothing Then
+                                    Dim TP As TextPointer = TRK.Start
                                     ' Font, size, style, weight and colour come from the first
                                     ' sample found. Later columns only add alignment and position.
                                     If Not HITeV Then
@@ -278,6 +276,21 @@ Partial Public Class MainWindow
             End If
         End If
     End Sub
+    Private Function FindSampleRange(Start As TextPointer, Value As String) As Documents.TextRange
+        Dim Pos As TextPointer = Start
+        Do While Pos IsNot Nothing
+            If Pos.GetPointerContext(LogicalDirection.Forward) = TextPointerContext.Text Then
+                Dim RunText As String = Pos.GetTextInRun(LogicalDirection.Forward)
+                Dim I As Integer = RunText.IndexOf(Value)
+                If I > -1 Then
+                    Dim SP As TextPointer = Pos.GetPositionAtOffset(I, LogicalDirection.Forward)
+                    Return New Documents.TextRange(SP, SP.GetPositionAtOffset(Value.Length, LogicalDirection.Forward))
+                End If
+            End If
+            Pos = Pos.GetNextContextPosition(LogicalDirection.Forward)
+        Loop
+        Return Nothing
+    End Function
 #End Region '                                                           Product Functions
 #Region "Alignment"
     ''' <summary>
