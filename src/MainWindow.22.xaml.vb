@@ -77,6 +77,9 @@ Partial Public Class MainWindow
                 Me.UnregisterName(CurrentSelection.Name)
                 TempCanvas.Children.Remove(TempCanvasG)
                 Dim TempRotation As Double = TempObject.SelectedItem.Rotation
+                ' The group's static rotation and mirror; GetRender gives Nothing when there is none.
+                Dim TempRT As Transform = GetRender(TempRotation, TempObject.SelectedItem.Mirror, TempCanvasG.Width / 2, TempCanvasG.Height / 2)
+                If TempRT Is Nothing Then TempRT = Transform.Identity
                 TONN.Remove(TempObject.SelectedItem.Type)
                 TempObject.Items.Remove(TempObject.SelectedItem)
                 Dim TempList As ListBox = CType(TempCanvasG.Children(0), ListBox)
@@ -92,8 +95,11 @@ Partial Public Class MainWindow
                         TempCanvasG.Children.Remove(TempObject)
                         TempList.Items.Remove(TempOrEnum)
 
-                        TempObject.SetValue(Canvas.LeftProperty, TempObject.GetValue(Canvas.LeftProperty) + TempX)
-                        TempObject.SetValue(Canvas.TopProperty, TempObject.GetValue(Canvas.TopProperty) + TempY)
+                        ' The member's centre is passed through the group's rotation and mirror
+                        ' transform before being moved back to page coordinates.
+                        Dim TempC As Point = TempRT.Transform(New Point(CDbl(TempObject.GetValue(Canvas.LeftProperty)) + TempObject.Width / 2, CDbl(TempObject.GetValue(Canvas.TopProperty)) + TempObject.Height / 2))
+                        TempObject.SetValue(Canvas.LeftProperty, TempC.X - TempObject.Width / 2 + TempX)
+                        TempObject.SetValue(Canvas.TopProperty, TempC.Y - TempObject.Height / 2 + TempY)
                         TempObject.SetValue(Panel.ZIndexProperty, 0)
                         ' The group's rotation is added to each member's own rotation, so a member
                         ' at 15 in a group at 30 ends up at 45.
