@@ -171,6 +171,9 @@ Partial Public Class MainWindow
             Case "Vertical"
                 If (Mirror And 1) <> 0 Then ScX = -1 Else ScX = 1
                 ScY = AnimationY.From.Value
+            Case "Both"
+                ScX = AnimationX.From.Value
+                ScY = AnimationY.From.Value
             Case Else
                 If (Mirror And 1) <> 0 Then ScX = -1 Else ScX = 1
                 If (Mirror And 2) <> 0 Then ScY = -1 Else ScY = 1
