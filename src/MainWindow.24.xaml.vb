@@ -41,6 +41,7 @@ Partial Public Class MainWindow
                 EffectDurationV.Value = 0
                 EffectLoopV.Value = 0
                 EffectReverseV.IsChecked = False
+                EffectTypeV.Text = "None"
             Else
                 ' When the combo text already matches its selected item, the object keeps its
                 ' stored settings and no defaults are applied.
@@ -54,7 +55,6 @@ Partial Public Class MainWindow
                 ' type text is set.
                 EffectDisable = True
                 EffectTypeV.Text = TempObject.SelectedItem.EffectType
-                EffectDisable = False
                 EffectDelayV.Value = TempObject.SelectedItem.EffectDelay
                 EffectDurationV.Value = TempObject.SelectedItem.EffectDuration
                 EffectLoopV.Value = TempObject.SelectedItem.EffectLoop
