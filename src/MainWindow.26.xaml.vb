@@ -206,6 +206,8 @@ Partial Public Class MainWindow
     Private Sub PlaySetupType(ByVal PType As Integer)
         ' Each type builds its command list from empty, and All (-10) leaves it empty.
         PlayDoMod.Items.Clear()
+        PlayCmdAll.Visibility = Visibility.Hidden
+        PlayCmdAll.IsChecked = False
         ' Types that do not set a count get 14 screens.
         Dim NoOfScreen As Integer = 14
         Select Case PType
@@ -456,7 +458,7 @@ Partial Public Class MainWindow
             If ds.ID <> -1 Then
                 ' Only a device on another player asks for confirmation. One on another screen of
                 ' this player is moved without asking.
-                If Val(PlayList.SelectedItem.Tag) <> ds.ID Then
+                If PlayList.SelectedItem Is Nothing OrElse Val(PlayList.SelectedItem.Tag) <> ds.ID Then
                     Title = "Do you want to you move Device, it already exists on -" & vbCrLf & vbCrLf
                     Title += "Customer: " + ds.Name & vbCrLf
                     Title += "Site: " + ds.Data & vbCrLf
@@ -472,6 +474,7 @@ Partial Public Class MainWindow
             ' A device sits in only one list, because it is removed from every screen list before
             ' being added to this one. Counting down keeps RemoveAt from shifting items not yet
             ' checked.
+            If Addedit.Contains("Edit") Then SenderObject.Items.Remove(SenderObject.SelectedItem)
             For C1 As Integer = 1 To MaxScrn
                 Dim LbName As ListBox = PlayScrnGrid.FindName("PlayUnitList" & C1)
                 If SenderObject IsNot Nothing Then
@@ -487,8 +490,6 @@ Partial Public Class MainWindow
                 Dim CurSel As Long = SenderObject.SelectedIndex
                 LbName.Text = Txt
                 SenderObject.Items.RemoveAt(CurSel)
-            Else
-                SenderObject.Items.Remove(SenderObject.SelectedItem)
             End If
         End If
     End Sub
