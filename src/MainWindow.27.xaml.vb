@@ -23,7 +23,7 @@ Partial Public Class MainWindow
         End If
     End Sub
     Private Sub PlayRebootM_SelectionChanged(sender As Object, e As SelectionChangedEventArgs) Handles PlayRebootM.SelectionChanged
-        If PlayRebootH.SelectedIndex <> -1 Then
+        If PlayRebootM.SelectedIndex <> -1 Then
             If PlayNoReboot.IsChecked Then
                 PlayNoReboot.IsChecked = False
             End If
@@ -105,21 +105,23 @@ Partial Public Class MainWindow
                     DR.Close()
                 End If
             Else ' EDIT Player
-                Dim DR = DBRead("SELECT PID,Name FROM player WHERE PID=" & PlayList.Items(PlayList.Tag).Tag & ";")
+                Dim DR = DBRead("SELECT PID,Name,SNCPU,SNLAN,SNHD FROM player WHERE PID=" & PlayList.Items(PlayList.Tag).Tag & ";")
                 NPID = CLng(Val(PlayList.SelectedItem.Tag)) ' Check that PID not changed!
                 Dim PNPlayerOk As Boolean = False
+                Dim OldUsr As String = ""
                 If DR Is Nothing Then ' Player DOES NOT exists
                     PNPlayerOk = True
                 Else
                     DR.Read()
                     If Val(DR.GetValue(0)) = NPID Then PNPlayerOk = True ' Player exists
+                    If PNPlayerOk Then OldUsr = GetPlayerInfo("User", DR.GetValue(2).ToString, DR.GetValue(3).ToString, DR.GetValue(4).ToString)
                     DR.Close()
                 End If
                 If PNPlayerOk Then
                     If DBExecute("UPDATE player SET Name='" & Globals.DBs(PlayName.Text) & "',ScreenNo=" & Val(PlayScreenNo.Text) & ",SNCPU='" & Globals.DBs(PlaySNCPU.Text) & "',SNLAN='" & Globals.DBs(PlaySNLAN.Text) & "',SNHD='" & Globals.DBs(PlaySNHD.Text) & "',Expires=" & Globals.DBDate(PlayExpires.SelectedDate) & ",OnStop=" & PlayOnStop.IsChecked & ",SID=" & PID & ",Reboot='" & RebootTime & "',STID='" & PlayGetScreens() & "',MainControl=" & UT & ",State='" & Globals.DBs(PlayState.Text) & "',Hardware='" & Globals.DBs(PlayHardware.Text) & "',SentUSB=" & PlaySentUSB.IsChecked & ",DemoTID=" & GetID(PlayDemoTID.SelectedItem) & ",BitCode=" & BC & ",Network='" & Globals.DBs(PlayNetwork.Text) & "' WHERE PID=" & NPID, "") Then
                         Select Case UT
                             Case Globals.Player, Globals.Recorder, Globals.RenderM, Globals.RenderW
-                                If PlaySNCPU.Tag.length > 0 Then DBExecute("DROP USER '" & Globals.DBs(PlaySNCPU.Tag.Substring(0, 16)) & "'@'%';", "")
+                                If OldUsr.Length >= 16 Then DBExecute("DROP USER '" & Globals.DBs(OldUsr.Substring(0, 16)) & "'@'%';", "")
                                 If DBExecute("GRANT SELECT,UPDATE,INSERT,DELETE ON lorbefen.* TO '" & Globals.DBs(Usr.Substring(0, 16)) & "'@'%' IDENTIFIED BY '" & Globals.DBs(Pwd.Substring(0, 16)) & "';", "") = 0 Then Err = ", could not create database User!"
                         End Select
                         If PlayState.Text = "Live" Then DBExecute("UPDATE custsite SET IsLive=1 WHERE SID=" & PID & ";", "")
@@ -146,6 +148,7 @@ Partial Public Class MainWindow
                     MsgBox("Player already exists!", MsgBoxStyle.Critical, "Cannot Update!")
                 End If
             End If
+            If Check Then
             Select Case UT
                 Case Globals.Demo, Globals.Device, Globals.USB, Globals.Proof, Globals.DemoRend, Globals.DeviceRend, Globals.USBRend ' Demo
                     Dim DR = DBRead("SELECT PID FROM player WHERE MainControl=" & Globals.Recorder & ";")
@@ -200,6 +203,7 @@ Partial Public Class MainWindow
             End Select
             PlayOnStop.Tag = PlayOnStop.IsChecked
             PlaySNCPU.Tag = PlaySNCPU.Text
+            End If
             If Check Then PlayRefreshNotes()
             Globals.DBTryClose() : Mouse.OverrideCursor = Nothing
         Else    ' Error something!  
