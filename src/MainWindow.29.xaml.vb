@@ -163,13 +163,14 @@ Partial Public Class MainWindow
         If FieldName = "Template.BackGround" Then SQL = "SELECT " & FieldName & ",customer.Name, template.Name FROM template LEFT JOIN customer ON template.CID = customer.CID WHERE " & FieldName & " LIKE '%" & Globals.DBs(FolderName) & "%' ORDER BY customer.Name,template.Name;"
         Dim DR As MySqlDataReader = DBRead(SQL)
         If DR IsNot Nothing Then
+            Try
             Do While DR.Read()
                 ' NULL fields cannot reference a file and are skipped.
                 If Not DR.IsDBNull(0) Then
                     If DR.GetString(0).Contains(Content) Then
                         If FieldName = "Template.BackGround" Then
                             ChkTxt += WhatTxt & DR.GetString(1) & " - " & DR.GetString(2) & vbNewLine
-                        ElseIf DR.GetInt32(4) = 0 Then
+                        ElseIf DR.IsDBNull(4) OrElse DR.GetInt32(4) = 0 Then
                             ChkTxt += WhatTxt & DR.GetString(3) & " part of a group object" & vbNewLine
                         Else
                             ChkTxt += WhatTxt & DR.GetString(1) & " - " & DR.GetString(2) & " - " & DR.GetString(3) & vbNewLine
@@ -177,7 +178,9 @@ Partial Public Class MainWindow
                     End If
                 End If
             Loop
+            Finally
             DR.Close()
+            End Try
         End If
         Return ChkTxt
     End Function
@@ -221,7 +224,7 @@ Partial Public Class MainWindow
                     Select Case MoveFile("\\" & Globals.MainDB & "\" & Globals.MasterPhotoLibraryName & "\" & N, "\\" & Globals.MainDB & "\" & Globals.MasterPhotoLibraryName & "\" & F)
                         Case -1
                             Thread.Sleep(1000)
-                            If CopyFile("\\" & Globals.MainDB & "\" & Globals.LocalResourcePrefix & "\" & F, "\\" & Globals.MainDB & "\" & Globals.MasterPhotoLibraryName & "\" & F) = -2 Then RetTxt = "|WARNING! Cannot copy " & Globals.LocalResourcePrefix & " " & N & " to " & Globals.MasterPhotoLibraryName & " " & F
+                            If CopyFile("\\" & Globals.MainDB & "\" & Globals.LocalResourcePrefix & "\" & F, "\\" & Globals.MainDB & "\" & Globals.MasterPhotoLibraryName & "\" & F) = -2 Then RetTxt = RetTxt & "|WARNING! Cannot copy " & Globals.LocalResourcePrefix & " " & N & " to " & Globals.MasterPhotoLibraryName & " " & F
                         Case -2
                             RetTxt = RetTxt & "|WARNING! Cannot copy " & Globals.MasterPhotoLibraryName & " " & N & " to " & F
                         Case -3
@@ -267,8 +270,8 @@ Partial Public Class MainWindow
                         Else
                             RetTxt += "|Failed to update object border colour!" & vbNewLine
                         End If
-                        TC.Err = RetTxt
                     End If
+                    TC.Err = RetTxt
                 Else
                     TC.Err = "ERROR! Failed to copy content file " & N & " to LR folder!"
                 End If
@@ -286,12 +289,13 @@ Partial Public Class MainWindow
     End Sub
 
     Private Sub SystBW_Change(sender As Object, e As ProgressChangedEventArgs)
-        ' Runs for every report (10 to 100), so the entry's colour and tooltip are set again each
-        ' time. Any "ERROR!" gives red, "|WARNING!" text alone gives yellow, and an empty Err
+        ' Runs for every report (10 to 100); the entry's colour and tooltip are set only at 100.
+        ' Any "ERROR!" gives red, "|WARNING!" text alone gives yellow, and an empty Err
         ' gives green.
         Dim FC As ContClass = e.UserState
         Dim TBox As TextBox = FC.Sender
-        If FC.Err.Length = 0 Then
+        If e.ProgressPercentage < 100 Then
+        ElseIf FC.Err.Length = 0 Then
             TBox.Background = Brushes.Green
             TBox.Tag = FC.Name
             If FC.Status > 0 Then
@@ -325,7 +329,7 @@ Partial Public Class MainWindow
                 Catch ex As Exception
                 End Try
             End If
-            STComboRemove("CFR")
+            If SystRename.Count = 0 OrElse (SystRename.Count = 1 AndAlso SystRename(0) Is FC) Then STComboRemove("CFR")
         End If
     End Sub
 
@@ -364,6 +368,7 @@ Partial Public Class MainWindow
         Dim ms As New IO.MemoryStream()
         Dim array As Byte() = (New UTF8Encoding()).GetBytes(Txt)
         ms.Write(array, 0, array.Length)
+        ms.Position = 0
         Dim txtmr As TextRange = New TextRange(FD.ContentStart, FD.ContentEnd)
         txtmr.Load(ms, DataFormats.Rtf)
         ms.Dispose()
