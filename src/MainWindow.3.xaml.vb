@@ -99,7 +99,7 @@ Partial Public Class MainWindow
             CPStrColl = My.Settings.PreviewLast
             If CPStrColl IsNot Nothing Then
                 For Each CurStr As String In CPStrColl
-                    If CurStr.IndexOf(UName) = 0 Then
+                    If CurStr.Length = UName.Length + "yyyyMMddHHmmss".Length AndAlso CurStr.StartsWith(UName, StringComparison.Ordinal) Then
                         UsrLastWrite = CurStr.Substring(UName.Length)
                         Exit For
                     End If
@@ -157,7 +157,7 @@ Partial Public Class MainWindow
                         DoEvents()
                         If Application.Current.Properties("TCAccept") = "OK" Then
                             'Accept new terms, save the acceptance to the database
-                            DBExecute("INSERT INTO system SET `Type`='TCCID',`Value`='" & UCID & "|" & UName & "|" & DBReturnStr("SELECT Name FROM customer WHERE CID=" & UCID & ";") & "|" & DBs(Application.Current.Properties("TCName")) & "|" & DBs(Application.Current.Properties("TCTitle")) & "',`Version`='" & BDVersion & "',Updated=NOW();")
+                            DBExecute("INSERT INTO system SET `Type`='TCCID',`Value`='" & UCID & "|" & DBs(UName) & "|" & DBs(DBReturnStr("SELECT Name FROM customer WHERE CID=" & UCID & ";")) & "|" & DBs(Application.Current.Properties("TCName")) & "|" & DBs(Application.Current.Properties("TCTitle")) & "',`Version`='" & BDVersion & "',Updated=NOW();")
                         Else
                             'T&C Failed or Cancelled, Login cancelled!
                             If NetworkConn Then NetworkDisconnect("\\" & DbHost & "\" & LocalResourcePrefix)
@@ -195,7 +195,7 @@ Partial Public Class MainWindow
                 'Set General Play Designer as UploadType
                 If SelPlay.Items.Count = 2 Then
                     ChangeDesigner(Val(SelPlay.Items(1).Type))
-                Else
+                ElseIf SelPlay.SelectedItem IsNot Nothing Then
                     ChangeDesigner(Val(SelPlay.SelectedItem.Type))
                 End If
 
@@ -485,7 +485,10 @@ Partial Public Class MainWindow
             Count += 1
             Dispatcher.BeginInvoke(DispatcherPriority.Normal, Sub() STComboUpdate("CP", Count, CPList.Count))
             Thread.Sleep(50)
-            If CPBW.CancellationPending Then Exit Sub
+            If CPBW.CancellationPending Then
+                e.Cancel = True
+                Exit Sub
+            End If
 
         Next
 
@@ -494,11 +497,12 @@ Partial Public Class MainWindow
     Private Sub CPBW_End(ByVal sender As Object, ByVal e As RunWorkerCompletedEventArgs)
 
         STComboRemove("CP")
+        If e.Cancelled Then Exit Sub
 
         If CPStrColl IsNot Nothing Then
             Dim CurStr As String = ""
             For Each StrItem As String In CPStrColl
-                If StrItem.IndexOf(UName) = 0 Then
+                If StrItem.Length = UName.Length + "yyyyMMddHHmmss".Length AndAlso StrItem.StartsWith(UName, StringComparison.Ordinal) Then
                     CurStr = StrItem
                     Exit For
                 End If
