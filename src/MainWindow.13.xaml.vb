@@ -45,14 +45,17 @@ Partial Public Class MainWindow
         Dim UTF As New UTF8Encoding()
         Dim BTE() As Byte = UTF.GetBytes(Str)
         MS.Write(BTE, 0, BTE.Length)
+        MS.Position = 0
         Dim RT As New TextRange(PP.ContentStart, PP.ContentEnd)
         Try
             RT.Load(MS, DataFormats.Rtf)
         Catch exR As Exception
             Try
+                MS.Position = 0
                 RT.Load(MS, DataFormats.Xaml)
             Catch exX As Exception
                 Try
+                    MS.Position = 0
                     RT.Load(MS, DataFormats.Text)
                 Catch exT As Exception
                     PP = Nothing

@@ -26,10 +26,13 @@ Partial Public Class MainWindow
         ' objects follow Lft, then Top.
         Dim MDR1 As MySqlDataReader = DBRead("SELECT tempobject.OID, template.Name, tempobject.Name, tempobject.Source FROM template RIGHT JOIN tempobject ON template.TID = tempobject.TID WHERE tempobject.Type Like 'Text%' AND template.CID=" & WL.ID & " ORDER BY template.Name, tempobject.Lft, tempobject.Top;")
         If MDR1 IsNot Nothing Then
+            Try
             Do While MDR1.Read
                 OL.Add(New ListClass(MDR1.GetInt32(0), MDR1.GetString(1), MDR1.GetString(2), MDR1.GetString(3)))
             Loop
+            Finally
             MDR1.Close()
+            End Try
             Dim ExStr As String = DoQ("Template Name") & CommaTxt & DoQ("Text Object Name") & CommaTxt & DoQ("Extracted Text") & Chr(13) & Chr(10)
             Dim TempName As String = ""
             Dim Cnt As Integer = 0
@@ -52,6 +55,7 @@ Partial Public Class MainWindow
                 Dim MS As New MemoryStream
                 Dim ByT As Byte() = New UTF8Encoding().GetBytes(TL.Type)
                 MS.Write(ByT, 0, ByT.Length)
+                MS.Position = 0
                 Dim RTR As New TextRange(RTBDL.ContentStart, RTBDL.ContentEnd)
                 Try
                     ' The source is tried as RTF, then XAML, then plain text. If all three fail,
@@ -59,9 +63,11 @@ Partial Public Class MainWindow
                     RTR.Load(MS, DataFormats.Rtf)
                 Catch ex As Exception
                     Try
+                        MS.Position = 0
                         RTR.Load(MS, DataFormats.Xaml)
                     Catch ex2 As Exception
                         Try
+                            MS.Position = 0
                             RTR.Load(MS, DataFormats.Text)
                         Catch ex3 As Exception
                             RTBDL = Nothing
@@ -86,14 +92,14 @@ Partial Public Class MainWindow
                                 End If
                             Next
                             If LCnt = 0 Then
-                                ' TCLine starts with a comma, so text cells begin in the fourth
-                                ' column on every row and the third column stays empty. Only the
+                                ' TCLine starts with a comma, so text cells begin in the third
+                                ' column on every row. Only the
                                 ' first non-blank line carries the template and object names;
                                 ' later lines leave those cells empty.
-                                ExStr &= DoQ(TempName2) & CommaTxt & DoQ(TL.Data) & CommaTxt & TCLine & Chr(13) & Chr(10)
+                                ExStr &= DoQ(TempName2) & CommaTxt & DoQ(TL.Data) & TCLine & Chr(13) & Chr(10)
                                 LCnt += 1
                             Else
-                                ExStr &= CommaTxt & CommaTxt & TCLine & Chr(13) & Chr(10)
+                                ExStr &= CommaTxt & TCLine & Chr(13) & Chr(10)
                             End If
                         End If
                     Next
@@ -188,6 +194,7 @@ Partial Public Class MainWindow
     Private Sub ProdGroupAdd_Click(sender As Object, e As RoutedEventArgs) Handles ProdGroupAdd.Click
         If CheckChanges(Tabs.SelectedIndex) Then
             ProdGroupList.SelectedIndex = -1
+            ProdGroupList.Tag = -1
             ProdGroupUpdate(-2)
             ' The "ADD" tag sends Apply to the insert branch. Add and Delete stay disabled until
             ' the group exists.
@@ -605,9 +612,9 @@ Partial Public Class MainWindow
                             If DIDList.Count > 0 Then
                                 For Each DID As String In DIDList
                                     ' CONCAT_WS puts a '|' before every non-NULL value of T00 to
-                                    ' T47 and skips NULL slots, so LIKE '%|DID%' tests whether any
-                                    ' slot starts with this display ID.
-                                    DBR = DBRead("SELECT schedule.PID FROM schedule WHERE CONCAT_WS('|','|',T00,T01,T02,T03,T04,T05,T06,T07,T08,T09,T10,T11,T12,T13,T14,T15,T16,T17,T18,T19,T20,T21,T22,T23,T24,T25,T26,T27,T28,T29,T30,T31,T32,T33,T34,T35,T36,T37,T38,T39,T40,T41,T42,T43,T44,T45,T46,T47) Like '%|" & DID & "%' GROUP BY schedule.PID;")
+                                    ' T47 and skips NULL slots, so LIKE '%|DID|%' tests whether any
+                                    ' slot holds this display ID.
+                                    DBR = DBRead("SELECT schedule.PID FROM schedule WHERE CONCAT_WS('|','|',T00,T01,T02,T03,T04,T05,T06,T07,T08,T09,T10,T11,T12,T13,T14,T15,T16,T17,T18,T19,T20,T21,T22,T23,T24,T25,T26,T27,T28,T29,T30,T31,T32,T33,T34,T35,T36,T37,T38,T39,T40,T41,T42,T43,T44,T45,T46,T47,'|') Like '%|" & DID & "|%' GROUP BY schedule.PID;")
                                     If DBR IsNot Nothing Then
                                         Do While DBR.Read
                                             Dim TID2 As Long = DBR.GetInt32(0)
