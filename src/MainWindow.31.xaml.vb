@@ -81,8 +81,8 @@ Partial Public Class MainWindow
                     ' overwrites it.
                     SQLL = "INSERT INTO productprice (CID,PDID,PPPrice1,PPPrice2,PPPrice3,PPSoldOut,PPBCName) VALUES (" & CID & "," & Globals.DBLID & ",'"
                     SQLL &= Globals.DBs(Item.Price1) & "','" & Globals.DBs(Item.Price2) & "','" & Globals.DBs(Item.Price3) & "'," & Item.SoldOut & ",'" & Globals.DBs(DefPriceBand) & "');"
-                    DBExecute(SQLL)
                     Item.PDID = Globals.DBLID
+                    DBExecute(SQLL)
                 End If
                 ' OK becomes True for every new row, whatever the inserts returned. For existing
                 ' rows it is set only when the price UPDATE succeeds. If nothing changed, the
