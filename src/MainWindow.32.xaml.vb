@@ -82,8 +82,8 @@ Partial Public Class MainWindow
             InputDialog.No.ToolTip = "Don't send changes to your screens and discard these changes"
         End If
         For Each Item As ListClass In Globals.ChangeList
-            If Not Done.Contains("|" & Item.Type & Item.ID) Then
-                Done = Done & "|" & Item.Type & Item.ID
+            If Not Done.Contains("|" & Item.Type & Item.ID & "|") Then
+                Done = Done & "|" & Item.Type & Item.ID & "|"
                 Select Case Item.Type
                     Case "TEMP"
                         InputDialog.Add("Template " & Item.Name, False, False)
@@ -263,7 +263,7 @@ Partial Public Class MainWindow
                 PlayDoMod.Visibility = Visibility.Collapsed
                 PlayDoModL.Visibility = Visibility.Collapsed
             End If
-            If FontsInstalled <> "MAIN" Then
+            If FontsInstalled <> "LOCAL" Then
                 If Not FontWorker.IsBusy Then
                     FontWorker.RunWorkerAsync()
                 End If
