@@ -218,9 +218,8 @@ Partial Public Class MainWindow
         Dim res As Boolean = True
         Try
             With New FileInfo(fURI).Directory
-                ' Folders named Z plus six digits and the content root itself are not content. A Z
-                ' name shorter than seven characters throws, and that also yields False.
-                If .Name.Substring(0, 1).ToUpper = "Z" AndAlso IsNumeric(.Name.Substring(1, 6)) Then res = False
+                ' Folders named Z plus six digits and the content root itself are not content.
+                If .Name.Length >= 7 AndAlso .Name.Substring(0, 1).ToUpper = "Z" AndAlso IsNumeric(.Name.Substring(1, 6)) Then res = False
                 If ContentPath.FullName = .FullName Then res = False
             End With
         Catch ex As Exception : res = False : End Try
@@ -241,7 +240,7 @@ Partial Public Class MainWindow
                 If n > 4 Then
                     Dim z As String = Mid(cV, n)
                     z = z.ToLower
-                    If IsNumeric(z.Substring(1, 6)) Then
+                    If z.Length >= 7 AndAlso IsNumeric(z.Substring(1, 6)) Then
                         ' A match counts only when the Z folder differs from CFolder. ZFolderIs
                         ' takes the text up to the next slash, and ZFileIs takes the rest.
                         If InStr(z, CFolder.ToLower) = 0 Then
@@ -358,7 +357,7 @@ Partial Public Class MainWindow
         For Each DirI As DirectoryInfo In ContentPath.GetDirectories()
             Dim CL As Boolean = True
             ' Unless AllFiles is set, Z plus six digit folders are kept. Fonts is always kept.
-            If Not (AllFiles) AndAlso DirI.Name.Substring(0, 1).ToUpper = "Z" AndAlso IsNumeric(DirI.Name.Substring(1, 6)) Then CL = False
+            If Not (AllFiles) AndAlso DirI.Name.Length >= 7 AndAlso DirI.Name.Substring(0, 1).ToUpper = "Z" AndAlso IsNumeric(DirI.Name.Substring(1, 6)) Then CL = False
             If DirI.Name = "Fonts" Then CL = False
             If CL Then
                 For Each FileI As FileInfo In DirI.GetFiles()
