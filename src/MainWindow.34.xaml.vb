@@ -18,15 +18,14 @@ Partial Public Class MainWindow
         If a > 0 Then
             R = True
         ElseIf a = 0 Then
-            Dim Cv As String = "1"
-            Dim CC As String = "1"
             For i = 0 To V.Count - 1
                 v1 = Val(V(i))
-                Cv &= v1.ToString("00")
                 c1 = Val(C(i))
-                CC &= c1.ToString("00")
+                If c1 <> v1 Then
+                    R = c1 > v1
+                    Exit For
+                End If
             Next
-            If Val(CC) > Val(Cv) Then R = True
         End If
         Return R
     End Function
@@ -131,6 +130,10 @@ Partial Public Class MainWindow
     End Sub
     Private Sub DSBW_DoWork(sender As Object, e As DoWorkEventArgs) Handles DisplayScheduleWorker.DoWork
         For Each L In DSList
+            If DisplayScheduleWorker.CancellationPending Then
+                e.Cancel = True
+                Exit For
+            End If
             Using W As New System.Net.WebClient
                 Dim PC As New Specialized.NameValueCollection
                 Dim S() As String = {"<BR>"}
@@ -252,12 +255,14 @@ Partial Public Class MainWindow
     End Function
     Private Function FileDC(ByVal cFile As String, ByVal Key As String) As String
         Dim fsIn As New FileStream(cFile, FileMode.Open, FileAccess.Read, FileShare.Read)
+        Dim CStream As CryptoStream = Nothing
+        Dim fsOut As FileStream = Nothing
         Try
             Dim TriDES As TripleDES = FileCD(Key)
             Dim FI As New FileInfo(cFile)
-            Dim CStream As New CryptoStream(fsIn, TriDES.CreateDecryptor, CryptoStreamMode.Read)
+            CStream = New CryptoStream(fsIn, TriDES.CreateDecryptor, CryptoStreamMode.Read)
             Dim TFile As String = TempPath.FullName & "\" & System.IO.Path.GetRandomFileName() & FI.Extension
-            Dim fsOut As New FileStream(TFile, FileMode.Create)
+            fsOut = New FileStream(TFile, FileMode.Create)
             Dim Data As Integer
             Do While (InlineAssignHelper(Data, CStream.ReadByte())) <> -1
                 fsOut.WriteByte(CType(Data, Byte))
@@ -268,6 +273,11 @@ Partial Public Class MainWindow
             FileDC = TFile
         Catch ex As Exception
             FileDC = ""
+            If fsOut IsNot Nothing Then fsOut.Close()
+            Try
+                If CStream IsNot Nothing Then CStream.Close()
+            Catch
+            End Try
             fsIn.Close()
         End Try
         fsIn.Dispose()
