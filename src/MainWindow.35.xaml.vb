@@ -27,7 +27,7 @@ Partial Public Class MainWindow
             Case "SiteStatus" : SQL = "SELECT CSID,CSStatus FROM custpaystatus WHERE CSID>0 ORDER BY CSID"
             Case "DigiList", "ScheDigiList" : If WH = "" Then WH = "WHERE CID=" & CCID Else WH = WH & " AND CID=" & CCID
                 SQL = "SELECT DID,Name FROM digital " & Trim(WH) & " ORDER BY Name"
-            Case "DigiSignList" : SQL = "SELECT" & " digilist.DLID" & ",template.Name" & ",digilist.OLevel" & ",digilist.RunTime" & ",digilist.Transition" & ",digilist.TransSecs" & ",digilist.DID" & ",digilist.TID" & ",customer.Name" & ",template.Main" & ",template.STID" & " FROM (digilist LEFT JOIN template ON ((digilist.TID = template.TID))) LEFT JOIN customer ON ((customer.CID = template.CID)) " _
+            Case "DigiSignList" : SQL = "SELECT" & " digilist.DLID" & ",template.Name" & ",digilist.OLevel" & ",digilist.RunTime" & ",digilist.Transition" & ",digilist.TransSecs" & ",digilist.DID" & ",digilist.TID" & ",customer.Name" & ",template.Main" & ",template.STID" & ",template.CID" & " FROM (digilist LEFT JOIN template ON ((digilist.TID = template.TID))) LEFT JOIN customer ON ((customer.CID = template.CID)) " _
                     & Trim(WH) & " ORDER BY OLevel"
             Case "DigiTempList" : If CCID > 0 Then If WH = "" Then WH = "WHERE template.CID=" & CCID Else WH = WH & " AND template.CID=" & CCID
                 SQL = "SELECT template.TID" & ", template.Name" & ", template.CID" & ", customer.Name AS Customer" & ",template.Main" & ",template.STID" & " FROM template LEFT JOIN customer ON customer.CID = template.CID " & Trim(WH) & " ORDER BY Name"
@@ -90,13 +90,13 @@ Partial Public Class MainWindow
         Tabs.FindName(UC).Tag = -1
         Dim DR = DBRead(SQL)
         If DR IsNot Nothing Then
-
+            Try
             Do While DR.Read()
                 Select Case UC
                     Case "DigiSignList" '>Digital Sign List - Main - Digital Sign and the Content for the Player
                         Dim DLI As New DigiTempListItem(DR.GetInt32(0), DR.GetString(1), DR.GetInt32(3), DR.GetString(4), DR.GetInt32(5), DR.GetInt32(7))
                         If SelCust.SelectedItem.ID > 1 Then
-                            If IsNonAlpha(DLI.DigiName.Substring(0, 1)) Or DR.GetInt32(2) = 1 Then
+                            If IsNonAlpha(DLI.DigiName.Substring(0, 1)) Or DR.GetInt32(11) = 1 Then
                                 DLI.ToolTip = FillListAddPreview("\\" & DbHost & "\" & LocalResourcePrefix & PreviewPath & "\" & CustName & "\" & RemoveFile(DR.GetString(1)) & ".mp4", DR.GetInt32(9), DR.GetInt16(10))
                             Else
                                 DLI.ToolTip = FillListAddPreview("\\" & DbHost & "\" & LocalResourcePrefix & PreviewPath & "\" & RemoveFile(DR.GetString(8)) & "\" & RemoveFile(DR.GetString(1)) & ".mp4", DR.GetInt32(9), DR.GetInt16(10))
@@ -208,7 +208,10 @@ Partial Public Class MainWindow
                 TextEnd += 1
                 If SelID > 0 AndAlso Int(DR.GetValue(0)) = SelID Then NewID = FoundID
             Loop
-
+            Catch
+                DR.Close() : DBTryClose()
+                Throw
+            End Try
             DR.Close()
         End If
         If Tabs.FindName(UC).Items.Count > 0 Then
@@ -235,7 +238,7 @@ Partial Public Class MainWindow
         End If
         If NewID > -1 Then
             Tabs.FindName(UC).SelectedIndex = NewID : Tabs.FindName(UC).Tag = NewID
-        ElseIf SelID < 0 AndAlso Tabs.FindName(UC).Items.Count >= Math.Abs(SelID) - 1 Then
+        ElseIf SelID < 0 AndAlso Tabs.FindName(UC).Items.Count > Math.Abs(SelID) - 1 Then
             Try
                 Tabs.FindName(UC).SelectedIndex = Math.Abs(SelID) - 1
                 Tabs.FindName(UC).Tag = Math.Abs(SelID) - 1
