@@ -134,7 +134,7 @@ Partial Public Class MainWindow
         ' Has no early exit, so the index of the last matching row is returned, or -1 if none.
         ' Empty cells are skipped.
         For Each SrcRow As DataRowView In DGItems
-            If Not String.IsNullOrEmpty(SrcRow(ColumnNo)) Then
+            If Not String.IsNullOrEmpty(SrcRow(ColumnNo).ToString) Then
                 If SrcRow(ColumnNo) = FindAs Then
                     FoundRow = DGItems.IndexOf(SrcRow)
                 End If
@@ -232,6 +232,7 @@ Partial Public Class MainWindow
             For Each ValueName As String In ValueKey.GetValueNames
                 FoundFonts.Add(ValueName & "|" & ValueKey.GetValue(ValueName))
             Next
+            ValueKey.Close()
             For Each FF As String In FontsCopy
                 Dim Found As Boolean = False
                 For Each FS As String In FoundFonts
@@ -253,6 +254,7 @@ Partial Public Class MainWindow
                                     ' "000000000012345 Fonts\name.ttf".
                                     FontsMoved.Add(Format(Now, "dd/MM/yyyy HH:mm:ss ") + Format(FI.Length, "000000000000000") + " Fonts\" + FI.Name)
                                 Catch ex As Exception
+                                    LogIt("Font " + FI.Name + " copy failed with " + ex.Message)
                                 End Try
                             End If
                         End If
@@ -268,16 +270,17 @@ Partial Public Class MainWindow
             If FontsMoved.Count > 0 Then
                 If Globals.DbHost = Globals.MainDB Then
                     ' Appends to the existing file, so earlier font records are kept.
-                    Dim LR As New StreamWriter("\\" + Globals.DbHost + "\" + Globals.LocalResourcePrefix + LCFile, True)
+                    Using LR As New StreamWriter("\\" + Globals.DbHost + "\" + Globals.LocalResourcePrefix + LCFile, True)
                     For Each FM As String In FontsMoved
                         LR.WriteLine(FM)
                     Next
-                    LR.Close()
+                    End Using
                 Else
                     Dim lstPID As New List(Of Long)
                     ' get the list of Players connected
                     Dim DR As MySqlDataReader = DBRead("SELECT player.PID,player.MainControl,customerlist.CID FROM player LEFT JOIN customerlist ON customerlist.SID = player.SID;")
                     If Not DR Is Nothing Then
+                        Try
                         While DR.Read
                             ' Recorders and renderers get every font change. Players get it only
                             ' when they belong to the selected customer UCID, and players with no
@@ -293,7 +296,9 @@ Partial Public Class MainWindow
                                     End If
                             End Select
                         End While
+                        Finally
                         DR.Close()
+                        End Try
                         For Each P As Long In lstPID
                             ' Put it into the mods table so the pending changes can be seen
                             DBExecute("INSERT INTO mods SET Type='MOD',Item='FONT',PID=" & P & ";", "")
