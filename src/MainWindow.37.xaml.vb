@@ -429,7 +429,7 @@ Partial Public Class MainWindow
                 'Trying to model for the 'virtual' playlist..start on the real one first
                 If DbHost = MainDB Then
                     If SelPlay.Items.Count = 2 Then
-                        If SelPlay.Items(1).Name.substring(0, 7) = "Virtual" Then
+                        If SelPlay.Items(1).Name.StartsWith("Virtual", StringComparison.Ordinal) Then
                             SelPlay.SelectedIndex = 1 'Doesn't seem right but this is the Virtual List
                         Else
                             SelPlay.SelectedIndex = 0

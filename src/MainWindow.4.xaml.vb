@@ -169,11 +169,11 @@ Partial Public Class MainWindow
                 Try
                     If DFile.Exists Then DFile.Delete()
                     SFile.CopyTo(DFile.FullName, True)
+                    My.Settings.BDInstaller = Long.Parse(SFile.LastWriteTime.ToString("yyyyMMddHHmmss"))
+                    My.Settings.UpgradeBD = True
+                    My.Settings.Save()
                 Catch ex As Exception
                 End Try
-                My.Settings.BDInstaller = Long.Parse(SFile.LastWriteTime.ToString("yyyyMMddHHmmss"))
-                My.Settings.UpgradeBD = True
-                My.Settings.Save()
             End If
         End If
     End Sub
@@ -227,7 +227,7 @@ Partial Public Class MainWindow
                 If UCID = 1 Then
                     FillList("SelPlay", "WHERE CID=" & _targetCid)
                     If SelPlay.Items.Count = 2 Then
-                        If SelPlay.Items.Item(1).Name.substring(0, 7) = "Virtual" Then SelPlay.SelectedIndex = 1
+                        If SelPlay.Items.Item(1).Name.StartsWith("Virtual", StringComparison.Ordinal) Then SelPlay.SelectedIndex = 1
                     End If
                 End If
                 EnableDigiSche(Val(SelPlay.SelectedItem.Type))
@@ -303,7 +303,7 @@ Partial Public Class MainWindow
                 If Results <> "" Then
                     If DateDiff(DateInterval.Minute, DateTime.Parse(Results), Now) > 5 Then
                         MsgBox("Sorry, Player has not connected within the last five minutes!", MsgBoxStyle.Exclamation, "Cannot connect!")
-                        DBOLD = Globals.DbHost
+                        Globals.DbHost = DBOLD
                         SelPlay.SelectedIndex = SelPlay.Tag
                     End If
                 End If
