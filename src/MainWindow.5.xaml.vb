@@ -26,8 +26,9 @@ Partial Public Class MainWindow
 
                     Dim LuUID As Long = GetID(UserList.Items(UserList.Tag))
                     Dim WhatDB As String = UserFull.Text
+                    Dim LuUser As String = DBReturnStr("SELECT UserName FROM user WHERE UID=" & LuUID & ";")
                     DBExecute("DELETE FROM user WHERE UID=" & LuUID, "")
-                    DBExecute("DROP USER '" & UserUser.Text & "';", "")
+                    DBExecute("DROP USER '" & DBs(LuUser) & "';", "")
                     DBExecute("FLUSH PRIVILEGES;", "")
                     If UName = "" Then UName = UserFull.Text
 
@@ -150,6 +151,7 @@ Partial Public Class MainWindow
                 End If
                 If (Integer.Parse(dr.GetValue(7).Chars(7)) And 1) > 0 Then
                     UserSpecial1.IsChecked = True
+                    UserSpecial1.IsEnabled = IsActive
                 Else
                     UserSpecial1.IsChecked = False
                     UserSpecial1.IsEnabled = IsActive
@@ -189,14 +191,14 @@ Partial Public Class MainWindow
     Private Sub UserLU_Run(sender As Object, e As DoWorkEventArgs)
         Dim X As String = UserLUID
         If X = UserLUID Then
-            Dim LastLogin As String = DBReturnStr("SELECT CONCAT(DATE_FORMAT(`When`,'%d/%m/%Y %H:%i:%S'),' ',`What`) FROM log WHERE `What` LIKE 'Login by " & X & "%' ORDER BY GID DESC;")
+            Dim LastLogin As String = DBReturnStr("SELECT CONCAT(DATE_FORMAT(`When`,'%d/%m/%Y %H:%i:%S'),' ',`What`) FROM log WHERE (`What` LIKE 'Login by " & X & " %' OR `What`='Login by " & X & "') ORDER BY GID DESC;")
             If LastLogin <> "" Then
                 Dim LL As String() = LastLogin.Split(" ")
                 Dispatcher.BeginInvoke(DispatcherPriority.Normal, Sub()
-                                                                      UserLastDate.Text = LL(0)
+                                                                      If X = CStr(UserUser.Tag) Then UserLastDate.Text = LL(0)
                                                                   End Sub)
                 Dispatcher.BeginInvoke(DispatcherPriority.Normal, Sub()
-                                                                      UserLastVersion.Text = LL(2)
+                                                                      If X = CStr(UserUser.Tag) Then UserLastVersion.Text = LL(2)
                                                                   End Sub)
             End If
         End If
@@ -205,14 +207,16 @@ Partial Public Class MainWindow
             Dim TCPath As New FileInfo("\\" & Globals.MainDB & "\" & LocalResourcePrefix & "\Z000000\T&C-" & X & "-" & TCFile & ".rtf")
             If TCPath.Exists Then
                 Dispatcher.BeginInvoke(DispatcherPriority.Normal, Sub()
-                                                                      UserViewTC.Tag = TCPath.FullName
+                                                                      If X = CStr(UserUser.Tag) Then UserViewTC.Tag = TCPath.FullName
                                                                   End Sub)
                 Dispatcher.BeginInvoke(DispatcherPriority.Normal, Sub()
-                                                                      UserViewTC.IsEnabled = True
+                                                                      If X = CStr(UserUser.Tag) Then UserViewTC.IsEnabled = True
                                                                   End Sub)
             End If
 
-            If X = UserLUID Then UserLUID = ""
+            Dispatcher.Invoke(Sub()
+                                  If X = UserLUID Then UserLUID = ""
+                              End Sub)
         End If
     End Sub
     Private Sub UserLU_End(sender As Object, e As RunWorkerCompletedEventArgs)
