@@ -23,7 +23,7 @@ Partial Public Class MainWindow
     ''' </summary>
     Private Sub CustDel_Click(sender As Object, e As RoutedEventArgs) Handles CustDel.Click
         Dim CID As Long
-        If CustList.Items.Count > 0 Then                                                    ' Check a company is selected to delete
+        If CustList.Items.Count > 0 AndAlso Val(CustList.Tag) > -1 Then                     ' Check a company is selected to delete
             CID = GetID(CustList.Items(CustList.Tag))                                       ' Get the CID
             ' Company 1 is protected from deletion.
             If CID = 1 Then                                                                 ' Can not delete the main company
@@ -170,14 +170,17 @@ Partial Public Class MainWindow
                                 Select Case Item.Type
                                     Case "Player"
                                         DBExecute("DELETE FROM player WHERE PID=" & Item.ID, "")
+                                        If Item.Data.Length >= 16 Then
+                                            DBExecute("DROP USER '" & Globals.DBs(Item.Data.Substring(0, 16)) & "';", "")
+                                        End If
                                     Case "Player & Schedule"
                                         DBExecute("DELETE FROM schedule WHERE PID=" & Item.ID, "")
                                         DBExecute("DELETE FROM player WHERE PID=" & Item.ID, "")
-                                        If Item.Data.Length > 0 Then
+                                        If Item.Data.Length >= 16 Then
                                             ' Data is filled only for the player control types
-                                            ' listed when the list was built. An empty Data means
-                                            ' there is no database login to drop.
-                                            DBExecute("DROP USER '" & Globals.DBs(Item.Data) & "';", "")
+                                            ' listed when the list was built. The login is the
+                                            ' first 16 characters of Data, as PlayApp creates it.
+                                            DBExecute("DROP USER '" & Globals.DBs(Item.Data.Substring(0, 16)) & "';", "")
                                         End If
                                     Case "Presentation"
                                         DBExecute("DELETE FROM digilist WHERE DID=" & Item.ID, "")
@@ -357,9 +360,9 @@ Partial Public Class MainWindow
                 End If
             Else
                 Dim FCID As Long = GetID(CustList.Items(CustList.Tag))
-                ' The update goes ahead when no row comes back, or when the row at the stored
-                ' index is the selected company.
-                Dim Dtr As MySqlDataReader = DBRead("SELECT CID,Name FROM customer WHERE CID=" & FCID & ";"), I As ListClass = CustList.SelectedItem
+                ' The update goes ahead when no row comes back, or when the row with the edited
+                ' name is the selected company.
+                Dim Dtr As MySqlDataReader = DBRead("SELECT CID,Name FROM customer WHERE Name='" & Globals.DBs(CustName.Text) & "';"), I As ListClass = CustList.SelectedItem
                 Dim IsFound As Boolean = False
                 If Dtr Is Nothing Then
                     IsFound = True
