@@ -178,13 +178,13 @@ Partial Public Class MainWindow
                 End If
             Else
                 Dim rs As MySqlDataReader
-                ' The row is looked up by the SID of the loaded item. The update runs only when
-                ' that SID equals the ID of the selected item.
-                rs = DBRead("SELECT SID,Name FROM custsite WHERE SID=" & GetID(SiteList.Items(SiteList.Tag)) & ";")
+                ' Another site of this customer with the same name is looked up. The update runs
+                ' only when no such site exists.
                 Dim SelItem As ListClass = SiteList.SelectedItem
+                rs = DBRead("SELECT SID,Name FROM custsite WHERE CID=" & CI & " AND Name='" & Globals.DBs(SiteName.Text) & "' AND SID<>" & SelItem.ID & ";")
                 Dim UpdateEntry As Boolean = False
                 If rs Is Nothing Then
-                    UpdateEntry = True  '--- This should never run as site can delete.....
+                    UpdateEntry = True  '--- No other site has this name.....
                 Else
                     rs.Read()
                     If Val(rs.GetValue(0)) = SelItem.ID Then
@@ -332,10 +332,10 @@ Partial Public Class MainWindow
                 DL.Add("Presentation " & DigiList.SelectedItem.Name, False, False)
                 For Each itm As DigiTempListItem In DigiSignList.Items
                     ' Each template is listed once even if it appears several times in the
-                    ' sequence; RCList keeps the IDs already added, each after a "|".
-                    If Not RCList.Contains("|" & itm.ID) Then
+                    ' sequence; RCList keeps the IDs already added, each between "|" marks.
+                    If Not RCList.Contains("|" & itm.ID & "|") Then
                         DL.Add("Template " & itm.DigiName, True, False)
-                        RCList &= "|" & itm.ID
+                        RCList &= "|" & itm.ID & "|"
                     End If
                 Next
                 ' The force re-render option is offered only when UCID is 1.
