@@ -232,6 +232,7 @@ Partial Public Class MainWindow
             If X Then
                 Select Case SelPlay.SelectedItem.Type
                     Case Globals.Player
+                        Day = Now.DayOfWeek + 1 : Row = ID
                         If Now.DayOfWeek + 1 = Day Then
                             Dim CTime As Long = DBReturn("SELECT T" & DBTo.ToString("00") & " FROM schedule WHERE Day=" & Day & " AND SNo=" & Row & " AND PID=" & PID & ";")
                             If Not NLat = CTime Then
@@ -350,17 +351,19 @@ Partial Public Class MainWindow
                     Globals.DbHost = Globals.MainDB
                     STLog.Text = "Copying Template to Main DB ..."
                     Dim SBG As String = DBGetBrushCheck("BackGround", TempCanvas.Background, -1)
+                    Dim CopyOK As Boolean = False
                     ' The timestamp suffix keeps the copied name distinct from the source.
                     If DBExecute("INSERT INTO template SET Name='" & Globals.DBs(TempName.Text & " " & Format(Date.Now, "dd-MM-yyyy HH.mm.ss")) & "'" & SBG & ",CID=" & TCID & ",Lck=" & ScreensV.Value & ",STID=" & PortraitV.IsChecked & ";", "") Then
                         ' The override is set only for the duration of this one save.
                         TempSaveDBOverride = True
                         TempSaveDB(Globals.DBLID)
                         TempSaveDBOverride = False
+                        CopyOK = True
                     Else
                         MsgBox("Cannot Copy Template " & TempName.Text & "!", MsgBoxStyle.Critical, "Cannot Copy!")
                     End If
                     Globals.DBTryClose()
-                    STLog.Text = "Template Copied to Main DB"
+                    If CopyOK Then STLog.Text = "Template Copied to Main DB" Else STLog.Text = "Template FAILED to copy to Main DB!"
                     Globals.DbHost = OrigID : DBConnect(Globals.DbHost)
                 Else
                     MsgBox("Cannot Copy Template to Main DB, Cannot Connect to Main DB!", MsgBoxStyle.Exclamation, "Copy Failed!")
