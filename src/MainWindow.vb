@@ -33,9 +33,9 @@ Partial Public Class MainWindow
                 If ListD.Count > 0 And DigiList.Items.Count > 0 Then
                     For Each DigiD As ListClass In DigiList.Items
                         For Each Dev As ListClass In ListD
-                            ' A player counts as affected when "|" and this presentation's ID
-                            ' appear anywhere in its schedule string.
-                            If Dev.Data.Contains("|" & DigiD.ID) Then
+                            ' A player counts as affected when this presentation's ID appears
+                            ' between "|" marks in its schedule string.
+                            If (Dev.Data & "|").Contains("|" & DigiD.ID & "|") Then
                                 CID = True
                                 ' Each player goes into ListDF only once, however many of the
                                 ' listed presentations it schedules.
@@ -65,7 +65,7 @@ Partial Public Class MainWindow
                     DInputList.No.ToolTip = "Don't send changes to your screens"
                     For Each Dev As ListClass In ListDF
                         ' Oldlst also keeps each player to a single line in the dialog.
-                        If Not Oldlst.Contains("|" & Dev.ID) Then
+                        If Not (Oldlst & "|").Contains("|" & Dev.ID & "|") Then
                             Oldlst &= "|" & Dev.ID
                             DInputList.Add("Schedule for Player " & Dev.Name, False, False)
                         End If
@@ -152,8 +152,8 @@ Partial Public Class MainWindow
                     MsgBox("Presentation already exists as " & DB.GetString(1) & "!", MsgBoxStyle.Critical, "Cannot Add!") : DB.Close()
                 End If
             Else
-                ' DigiList.Tag holds the index of the presentation being edited.
-                Dim DB As MySqlDataReader = DBRead("SELECT DID,Name FROM digital WHERE DID=" & GetID(DigiList.Items(DigiList.Tag)) & ";")
+                ' This looks for the new name under the chosen customer.
+                Dim DB As MySqlDataReader = DBRead("SELECT DID,Name FROM digital WHERE CID=" & CID_ID & " AND Name='" & Globals.DBs(DigiName.Text) & "';")
                 Dim CI As ListClass = DigiList.SelectedItem, Add As Boolean
                 Add = False
                 If DB Is Nothing Then
@@ -195,7 +195,7 @@ Partial Public Class MainWindow
                                 Dim ListD As New List(Of ListClass)
                                 ' This uses the same "|" and ID match as the site update. GROUP BY
                                 ' returns each player only once.
-                                DB = DBRead("SELECT schedule.PID FROM schedule WHERE PID=" & SelPlay.SelectedItem.ID & " AND CONCAT_WS('|','|',T00,T01,T02,T03,T04,T05,T06,T07,T08,T09,T10,T11,T12,T13,T14,T15,T16,T17,T18,T19,T20,T21,T22,T23,T24,T25,T26,T27,T28,T29,T30,T31,T32,T33,T34,T35,T36,T37,T38,T39,T40,T41,T42,T43,T44,T45,T46,T47) Like '%|" & CI.ID & "%' GROUP BY schedule.PID;")
+                                DB = DBRead("SELECT schedule.PID FROM schedule WHERE PID=" & SelPlay.SelectedItem.ID & " AND CONCAT_WS('|','|',T00,T01,T02,T03,T04,T05,T06,T07,T08,T09,T10,T11,T12,T13,T14,T15,T16,T17,T18,T19,T20,T21,T22,T23,T24,T25,T26,T27,T28,T29,T30,T31,T32,T33,T34,T35,T36,T37,T38,T39,T40,T41,T42,T43,T44,T45,T46,T47,'|') Like '%|" & CI.ID & "|%' GROUP BY schedule.PID;")
                                 If DB IsNot Nothing Then
                                     Do While DB.Read
                                         ListD.Add(New ListClass(CI.ID, CI.Name, "", "DIGI", DB.GetInt32(0)))
@@ -339,6 +339,7 @@ Partial Public Class MainWindow
             ' The dragged item is taken out before it is put back in, so it ends up in the list
             ' only once.
             DigiSignList.Items.Remove(DragO)
+            If DigiSignSelInd > DigiSignList.Items.Count Then DigiSignSelInd = -1
             If DigiSignSelInd = -1 Then
                 DigiSignList.Items.Add(DragO)
             Else
@@ -358,6 +359,7 @@ Partial Public Class MainWindow
             DragO2.ToolTip = e.Data.GetData("DigiTemp").ToolTip
             DigiTempListItemAddHandlers(DragO2)
             DigiDisable = False
+            If DigiSignSelInd > DigiSignList.Items.Count Then DigiSignSelInd = -1
             If DigiSignSelInd = -1 Then
                 DigiSignList.Items.Add(DragO2)
             Else
