@@ -90,7 +90,11 @@ Namespace My
                     ' The type is recorded before New T() so that any reentry during construction
                     ' meets the check above.
                     s_WindowBeingCreated.Add(GetType(T), Nothing)
-                    Return New T()
+                    Try
+                        Return New T()
+                    Finally
+                        s_WindowBeingCreated.Remove(GetType(T))
+                    End Try
                 End If
                 Return instance
             End Function
