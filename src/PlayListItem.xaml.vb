@@ -35,13 +35,13 @@ Public Class PlayListItem
                 If MinsDiff < 6 Then
                     PNo.Background = Brushes.Lime
                 Else
-                    If MinsDiff >= 6 AndAlso MinsDiff <= 4 * 60 * 60 Then
+                    If MinsDiff >= 6 AndAlso MinsDiff <= 4 * 60 Then
                         PNo.Background = Brushes.Yellow
                     Else
-                        If MinsDiff >= 4 * 60 * 60 + 1 AndAlso MinsDiff <= 23 * 60 * 60 + 59 * 60 + 59 Then
+                        If MinsDiff >= 4 * 60 + 1 AndAlso MinsDiff <= 23 * 60 + 59 Then
                             PNo.Background = Brushes.Orange
                         Else
-                            If MinsDiff >= 24 * 60 * 60 Then
+                            If MinsDiff >= 24 * 60 Then
                                 PNo.Background = Brushes.Red
                             End If
                         End If
