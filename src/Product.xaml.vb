@@ -177,7 +177,7 @@ Partial Public Class Product
         Get
             ' When the stored text has no leading PF entry, the current filter is put in front. An
             ' empty filter is rebuilt from the visible items first, which also overwrites sFilter.
-            If Not sItemLayout.Substring(0, 2) = "PF" Then
+            If Not sItemLayout.StartsWith("PF") Then
                 If sFilter.Length = 0 Then
                     Return "PF" & GetFilter() & "|" & sItemLayout
                 Else
@@ -197,7 +197,7 @@ Partial Public Class Product
                 ' Columns not named in the text are not switched off; they keep their earlier
                 ' settings.
                 For Each Entry As String In sItemLayout.Split("|")
-                    Select Case Entry.Substring(0, 2)
+                    Select Case Mid(Entry, 1, 2)
                         Case "PF" 'Products
                             sFilter = Entry.Substring(2)
                             SetFilter()
@@ -434,7 +434,7 @@ Partial Public Class Product
     ''' </summary>
     Private Sub SetFilter()
         For Each Item As ProductItem In PList.Children
-            If sFilter.Contains("#" & Item.PDID) Then
+            If (sFilter & "#").Contains("#" & Item.PDID & "#") Then
                 Item.Visibility = Visibility.Visible
             Else
                 Item.Visibility = Visibility.Collapsed
@@ -468,7 +468,7 @@ Partial Public Class Product
         End If
         ' Every entry starts with "|", so the first character is dropped to avoid a leading
         ' separator.
-        sItemLayout = sItemLayout.Substring(1)
+        If sItemLayout.Length > 0 Then sItemLayout = sItemLayout.Substring(1)
         ' Every child gets the same layout text, so all rows share one column arrangement.
         For Each i As ProductItem In PList.Children
             i.ItemLayout = sItemLayout
