@@ -98,6 +98,7 @@ Partial Public Class MainWindow
     End Sub
     Private Sub BannerClose()
         NameUpdate(RTBanner.Text.Replace(Chr(9), " ").Trim)
+        RTBanner.Edit = False
         RTBanner = Nothing
         DisableControls = False
         DisableType = 0

@@ -198,7 +198,7 @@ Public Class ScrollBanner
 
     Private Sub Banner_SizeChanged(sender As Object, e As SizeChangedEventArgs) Handles Me.SizeChanged
         ' From and To are computed from the current sizes, so a resize must rebuild the animation.
-        DoScroll()
+        If Not EditV Then DoScroll()
     End Sub
 
 End Class
