@@ -92,7 +92,7 @@ Public Class ValueSlider
         Pick.Margin = New Thickness(xLoc, 1, 0, 0)
         ' With the default width 250 and range 0–100, the handle travels 200 pixels, so xLoc 100
         ' gives Int(0.5 * 100) = 50.
-        ValV = Int(((MaxV - MinV) / (Slider.Width - 50)) * xLoc)
+        ValV = MinV + Int(((MaxV - MinV) / (Slider.Width - 50)) * xLoc)
         If ValV > MaxV Then ValV = MaxV
         ' The leftmost handle position always maps to MinV.
         If xLoc = 1 Then ValV = MinV
@@ -112,7 +112,7 @@ Public Class ValueSlider
         ' This keeps the caret at the end while the user types.
         Text.SelectionStart = Text.Text.Length
         CancelSub = False
-        Dim xLoc As Double = ((Slider.Width - 50) / (MaxV - MinV)) * ValV
+        Dim xLoc As Double = ((Slider.Width - 50) / (MaxV - MinV)) * (ValV - MinV)
         If xLoc > Back.Width - 20 Then xLoc = Slider.Width - 50
         If xLoc < 1 Then xLoc = 1
         If xLoc > 0 Then Pick.Margin = New Thickness(xLoc, 1, 0, 0)
