@@ -19,6 +19,7 @@ Class TextBar
 
         Me.Tag = ""
         TB.Text = ""
+        Me.Value = 0
     End Sub
 
     Public Sub New(TagTxt As String, Txt As String)
@@ -26,6 +27,7 @@ Class TextBar
 
         Me.Tag = TagTxt
         TB.Text = Txt
+        Me.Value = 0
     End Sub
 
     Public Sub New(TagTxt As String, Txt As String, ToolTipTxt As String)
@@ -34,8 +36,7 @@ Class TextBar
         Me.Tag = TagTxt
         Me.ToolTip = ToolTipTxt
         TB.Text = Txt
-        PB.Value = Value
-        PT.Text = Value & "%"
+        Me.Value = 0
     End Sub
 
     Public Property Log As String
