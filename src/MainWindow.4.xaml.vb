@@ -435,6 +435,7 @@ Partial Public Class MainWindow
                 STCombo.Text = T.Text
                 STCombo.Value = T.Value
                 STCombo.ErrLog = T.ErrLog
+                STCombo.IsError = T.IsError
             End If
         End If
     End Sub

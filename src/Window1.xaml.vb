@@ -307,6 +307,9 @@ Partial Public Class MainWindow
 
         STCombo.Tag = Tag
         STCombo.Text = Txt
+        STCombo.Value = T.Value
+        STCombo.ErrLog = T.ErrLog
+        STCombo.IsError = T.IsError
         STComboToolTip()
 
     End Sub
@@ -323,6 +326,7 @@ Partial Public Class MainWindow
         STCombo.ErrLog = TxtBar.ErrLog
         STCombo.Text = TxtBar.Text
         STCombo.Value = TxtBar.Value
+        STCombo.IsError = TxtBar.IsError
         STCombo.Foreground = TxtBar.Foreground
         STComboSPSV.Visibility = Visibility.Collapsed
 
@@ -377,6 +381,8 @@ Partial Public Class MainWindow
 
         I -= E
         Select Case I
+            Case 0
+                S = "No Background Tasks"
             Case 1
                 S = "1 Background Task"
             Case Is > 1
