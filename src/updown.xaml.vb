@@ -1,3 +1,4 @@
+Imports System.Globalization
 Imports System.Windows
 Imports System.Windows.Controls
 Imports System.Windows.Input
@@ -155,7 +156,13 @@ Class NumericUpDown
                     RVal = Val(a(0))
                 End If
             Case Else
-                RVal = Val(Replace(Txt, SF, ""))
+                Dim s As String = Replace(Txt, SF, "")
+                Dim d As Double
+                If Double.TryParse(s, NumberStyles.Float, CultureInfo.CurrentCulture, d) Then
+                    RVal = d
+                Else
+                    RVal = Val(s)
+                End If
         End Select
     End Function
 
