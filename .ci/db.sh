@@ -88,7 +88,7 @@ KEY="$(printf '%s' "$FIRST_USER" | iconv -t UTF-16LE | openssl dgst -md5 -binary
 DERIVED="$(printf '%s' "$FIRST_PASS" | iconv -t UTF-16LE | openssl enc -des-ede-cbc -K "$KEY" -iv 0000000000000000 | base64 -w0 | cut -c1-16)"
 usersql() { mariadb -h 127.0.0.1 -u "$FIRST_USER" --password="$DERIVED" lorbefen -N "$@"; }
 
-# The statements the log-in runs, in order (src/MainWindow.3.xaml.vb, MainWindow.37.xaml.vb).
+# The statements the log-in runs, in order (src/MainWindow.Login.vb, MainWindow.Utilities.vb).
 ACCESS="$(usersql -e "SELECT * FROM user WHERE UserName='$FIRST_USER'" | cut -f8)" \
     || fail "$FIRST_USER cannot log in with the derived password"
 [ "$ACCESS" = "444444414" ] || fail "user row of $FIRST_USER not found (Access '$ACCESS')"

@@ -2,7 +2,7 @@
 ''' Template preview, shown as a player shows it: borderless, top left, at the template's size.
 ''' Reads the database host, user, password and template ID from application properties "Data",
 ''' "User", "Pass" and "Temp". The objects are built, and their effects started, by the designer's
-''' loader in MainWindow (Preview region, MainWindow.52.xaml.vb). Escape closes it.
+''' loader in MainWindow (Preview region, MainWindow.Preview.vb). Escape closes it.
 ''' </summary>
 Public Class PlayerWindow
     ' The designer's members are reached on the running main window.

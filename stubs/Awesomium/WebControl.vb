@@ -1,4 +1,4 @@
-' Stand-in for the Awesomium library (browser engine); written from its callers in src/ (DoWeb in MainWindow.38.xaml.vb).
+' Stand-in for the Awesomium library (browser engine); written from its callers in src/ (DoWeb in MainWindow.ObjectBuilders.vb).
 ' No page is rendered: the control shows the address it holds.
 Imports System.Windows.Controls
 
