@@ -103,7 +103,7 @@ Public Class ImportExport
         Import.Visibility = Visibility.Collapsed
         NoHeader.Visibility = Visibility.Collapsed
         IsTempImport = True
-        DisableControls(False)
+        EnableControls(False)
         IBGW_Complete(Nothing, Nothing)
       End If
     Next
@@ -124,12 +124,12 @@ Public Class ImportExport
   End Sub
   Private Sub IBGW_Start(ImportFile As String)
     If IBGW.IsBusy = False Then
-      DisableControls(False)
+      EnableControls(False)
       Status.Text = "Importing data, please wait ..."
       IBGW.RunWorkerAsync(ImportFile)
     End If
   End Sub
-  Private Sub DisableControls(State As Boolean)
+  Private Sub EnableControls(State As Boolean)
     If State = True Then
       Mouse.OverrideCursor = Nothing
     Else
@@ -203,7 +203,7 @@ Public Class ImportExport
       ImportGrid.ColumnDefinitions.Clear()
       ImportGrid.RowDefinitions.Clear()
       Status.Text = "Import failed: " & e.Error.Message
-      DisableControls(True)
+      EnableControls(True)
       Transfer.IsEnabled = False
       Exit Sub
     End If
@@ -284,7 +284,7 @@ Public Class ImportExport
       Status.Text = "Imported " & dt.Rows.Count & " rows, showing " & CStr(ProductRow - 1) & " rows, before you can transfer these into Products, make sure no headers have a *"
     End If
     If dt.Rows.Count > 0 Then Transfer.IsEnabled = True
-    DisableControls(True)
+    EnableControls(True)
   End Sub
   Private Sub Combo_Changed(sender As Object, e As SelectionChangedEventArgs)
     Dim cb = CType(sender, ComboBox)
@@ -352,7 +352,7 @@ Public Class ImportExport
       MsgBox("You have selected more than one of these headers" + AllError.Substring(1), vbExclamation, "Cannot Transfer!")
     End If
     If Answer = vbYes AndAlso TBGW.IsBusy = False Then
-      DisableControls(False)
+      EnableControls(False)
       ProgBar.Value = 0
       ProgBar.Visibility = Visibility.Visible
       Status.Text = "Transferring " & DS.Tables("Import").Rows.Count & " rows, please wait ..."
@@ -563,7 +563,7 @@ Public Class ImportExport
     If e.Error IsNot Nothing Then
       Status.Text = "Transfer failed: " & e.Error.Message
       ProgBar.Visibility = Visibility.Collapsed
-      DisableControls(True)
+      EnableControls(True)
       Exit Sub
     End If
     Status.Text = "Transferred " & (ProductAdd + ProductEdit + ProductIgnore + ProductErr) & " Products, New Products " & ProductAdd & ", Updated Products " & ProductEdit & ", Products found with no changes " & ProductIgnore & ", Products not Imported " & ProductErr
@@ -580,7 +580,7 @@ Public Class ImportExport
       Enabled = False
     End If
     ProgBar.Visibility = Visibility.Collapsed
-    DisableControls(True)
+    EnableControls(True)
     Transfer.IsEnabled = Enabled
   End Sub
 
@@ -607,7 +607,7 @@ Public Class ImportExport
     If Product.Tag > 0 Then
       ExportFile = SaveFile(sCustomerName + " - Products Dated " + Now.ToString("dd-MM-yyyy HH.mm.ss") + ".csv")
       If ExportFile.Length > 0 Then
-        DisableControls(False)
+        EnableControls(False)
         If EBGW.IsBusy = False Then EBGW.RunWorkerAsync()
       End If
     End If
@@ -655,7 +655,7 @@ Public Class ImportExport
     Else
       Status.Text = "Exported Products to file called " + ExportFile
     End If
-    DisableControls(True)
+    EnableControls(True)
   End Sub
   Private Function OpenFile() As String
     ' FileName stays empty when the dialog is cancelled, and callers check Length > 0.

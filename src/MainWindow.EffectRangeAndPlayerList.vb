@@ -530,18 +530,18 @@ Partial Public Class MainWindow
                 ' Everything still needed is copied into locals, because nothing can be read from
                 ' PL after Close.
                 Dim SOrder As String = PL.GetString(14)
-                Dim PT As Long = PL.GetInt32(0)
-                Dim TID As String = PlayScreenNo.Text
+                Dim LoadedPID As Long = PL.GetInt32(0)
+                Dim ScreenNoTxt As String = PlayScreenNo.Text
                 Dim PI As Integer = PL.GetInt16(15)
                 PL.Close()
                 PlaySetupType(PI)
                 ' The loaded screen number is re-applied after PlaySetupType, so the box shows the
                 ' database value.
-                PlayScreenNo.Text = TID
+                PlayScreenNo.Text = ScreenNoTxt
                 ' Screen 1 maps to index 0. A screen number of 0 or non-numeric text gives -1,
                 ' which means no selection.
-                PlayScreenNo.SelectedIndex = Val(TID) - 1
-                PlaySetupScreens(Val(PlayScreenNo.Text), SOrder, PT)
+                PlayScreenNo.SelectedIndex = Val(ScreenNoTxt) - 1
+                PlaySetupScreens(Val(PlayScreenNo.Text), SOrder, LoadedPID)
                 PlayDoMod.IsEnabled = True
                 PlayModReSync.IsEnabled = True
                 PlayModRestart.IsEnabled = True

@@ -96,7 +96,7 @@ Partial Public Class MainWindow
                     Case "DigiSignList" '>Digital Sign List - Main - Digital Sign and the Content for the Player
                         Dim DLI As New DigiTempListItem(DR.GetInt32(0), DR.GetString(1), DR.GetInt32(3), DR.GetString(4), DR.GetInt32(5), DR.GetInt32(7))
                         If SelCust.SelectedItem.ID > 1 Then
-                            If IsNonAlpha(DLI.DigiName.Substring(0, 1)) Or DR.GetInt32(11) = 1 Then
+                            If IsNonAlphanumeric(DLI.DigiName.Substring(0, 1)) Or DR.GetInt32(11) = 1 Then
                                 DLI.ToolTip = FillListAddPreview("\\" & DbHost & "\" & LocalResourcePrefix & PreviewPath & "\" & CustName & "\" & RemoveFile(DR.GetString(1)) & ".mp4", DR.GetInt32(9), DR.GetInt16(10))
                             Else
                                 DLI.ToolTip = FillListAddPreview("\\" & DbHost & "\" & LocalResourcePrefix & PreviewPath & "\" & RemoveFile(DR.GetString(8)) & "\" & RemoveFile(DR.GetString(1)) & ".mp4", DR.GetInt32(9), DR.GetInt16(10))
@@ -157,7 +157,7 @@ Partial Public Class MainWindow
                         Dim TB = FillListAddTB(Brushes.Transparent.ToString, DR.GetString(1), DR.GetInt32(0))
                         If DbHost = MainDB Then If SelCust.SelectedItem.ID > 1 Then If DR.GetInt32(2) = 1 Then TB.Foreground = Brushes.Green : TB.FontWeight = FontWeights.Bold
                         If SelCust.SelectedItem.ID > 1 Then
-                            If IsNonAlpha(TB.Text.Substring(0, 1)) Or DR.GetInt32(2) = 1 Then
+                            If IsNonAlphanumeric(TB.Text.Substring(0, 1)) Or DR.GetInt32(2) = 1 Then
                                 TB.Foreground = Brushes.Green : TB.FontWeight = FontWeights.Bold
 
                                 TB.ToolTip = FillListAddPreview("\\" & DbHost & "\" & LocalResourcePrefix & PreviewPath & "\" & CustName & "\" & RemoveFile(DR.GetString(1)) & ".mp4", DR.GetInt32(4), DR.GetInt16(5))

@@ -35,7 +35,7 @@ Partial Public Class MainWindow
     Private Sub PlayApp_Click(sender As Object, e As RoutedEventArgs) Handles PlayApp.Click
         Dim Err As String = ""
         Dim Fld As String = ""
-        Dim PID As Long = 0
+        Dim SID As Long = 0
         Dim Check As Boolean = False
         PlayName.Text = PlayName.Text.Trim
         If (PlaySNCPU.Text.Length + PlaySNLAN.Text.Length + PlaySNHD.Text.Length) < 20 Then
@@ -59,7 +59,7 @@ Partial Public Class MainWindow
             Err = "Player Name cannot have the & character!"
         End If
         If PlaySID.SelectedIndex > -1 Then
-            PID = GetID(PlaySID.SelectedItem)
+            SID = GetID(PlaySID.SelectedItem)
         End If
         Dim BC As Integer = 0
         If PlayTraining.IsChecked Then BC += 1
@@ -74,7 +74,7 @@ Partial Public Class MainWindow
             If PlayApp.Tag = "ADD" Then ' Add Player
                 Dim DR = DBRead("SELECT PID,Name FROM player WHERE Name='" & Globals.DBs(PlayName.Text) & "'")
                 If DR Is Nothing Then ' Player DOES NOT exists
-                    If DBExecute("INSERT INTO player (Name,ScreenNo,SNCPU,SNLAN,SNHD,Expires,OnStop,SID,Reboot,STID,MainControl,State,Hardware,SentUSB,DemoTID,BitCode,Network)" & " VALUES (" & "'" & Globals.DBs(PlayName.Text) & "'," & Val(PlayScreenNo.Text) & ",'" & Globals.DBs(PlaySNCPU.Text) & "','" & Globals.DBs(PlaySNLAN.Text) & "','" & Globals.DBs(PlaySNHD.Text) & "'," & Globals.DBDate(PlayExpires.SelectedDate) & "," & PlayOnStop.IsChecked & "," & PID & ",'" & RebootTime & "','" & PlayGetScreens() & "'," & UT & ",'" & Globals.DBs(PlayState.Text) & "','" & Globals.DBs(PlayHardware.Text) & "'," & PlaySentUSB.IsChecked & "," & GetID(PlayDemoTID.SelectedItem) & "," & BC & ",'" & Globals.DBs(PlayNetwork.Text) & "');", "") Then
+                    If DBExecute("INSERT INTO player (Name,ScreenNo,SNCPU,SNLAN,SNHD,Expires,OnStop,SID,Reboot,STID,MainControl,State,Hardware,SentUSB,DemoTID,BitCode,Network)" & " VALUES (" & "'" & Globals.DBs(PlayName.Text) & "'," & Val(PlayScreenNo.Text) & ",'" & Globals.DBs(PlaySNCPU.Text) & "','" & Globals.DBs(PlaySNLAN.Text) & "','" & Globals.DBs(PlaySNHD.Text) & "'," & Globals.DBDate(PlayExpires.SelectedDate) & "," & PlayOnStop.IsChecked & "," & SID & ",'" & RebootTime & "','" & PlayGetScreens() & "'," & UT & ",'" & Globals.DBs(PlayState.Text) & "','" & Globals.DBs(PlayHardware.Text) & "'," & PlaySentUSB.IsChecked & "," & GetID(PlayDemoTID.SelectedItem) & "," & BC & ",'" & Globals.DBs(PlayNetwork.Text) & "');", "") Then
                         NPID = Globals.DBLID
                         Select Case UT
                             Case Globals.Player, Globals.Recorder, Globals.RenderM, Globals.RenderW
@@ -118,13 +118,13 @@ Partial Public Class MainWindow
                     DR.Close()
                 End If
                 If PNPlayerOk Then
-                    If DBExecute("UPDATE player SET Name='" & Globals.DBs(PlayName.Text) & "',ScreenNo=" & Val(PlayScreenNo.Text) & ",SNCPU='" & Globals.DBs(PlaySNCPU.Text) & "',SNLAN='" & Globals.DBs(PlaySNLAN.Text) & "',SNHD='" & Globals.DBs(PlaySNHD.Text) & "',Expires=" & Globals.DBDate(PlayExpires.SelectedDate) & ",OnStop=" & PlayOnStop.IsChecked & ",SID=" & PID & ",Reboot='" & RebootTime & "',STID='" & PlayGetScreens() & "',MainControl=" & UT & ",State='" & Globals.DBs(PlayState.Text) & "',Hardware='" & Globals.DBs(PlayHardware.Text) & "',SentUSB=" & PlaySentUSB.IsChecked & ",DemoTID=" & GetID(PlayDemoTID.SelectedItem) & ",BitCode=" & BC & ",Network='" & Globals.DBs(PlayNetwork.Text) & "' WHERE PID=" & NPID, "") Then
+                    If DBExecute("UPDATE player SET Name='" & Globals.DBs(PlayName.Text) & "',ScreenNo=" & Val(PlayScreenNo.Text) & ",SNCPU='" & Globals.DBs(PlaySNCPU.Text) & "',SNLAN='" & Globals.DBs(PlaySNLAN.Text) & "',SNHD='" & Globals.DBs(PlaySNHD.Text) & "',Expires=" & Globals.DBDate(PlayExpires.SelectedDate) & ",OnStop=" & PlayOnStop.IsChecked & ",SID=" & SID & ",Reboot='" & RebootTime & "',STID='" & PlayGetScreens() & "',MainControl=" & UT & ",State='" & Globals.DBs(PlayState.Text) & "',Hardware='" & Globals.DBs(PlayHardware.Text) & "',SentUSB=" & PlaySentUSB.IsChecked & ",DemoTID=" & GetID(PlayDemoTID.SelectedItem) & ",BitCode=" & BC & ",Network='" & Globals.DBs(PlayNetwork.Text) & "' WHERE PID=" & NPID, "") Then
                         Select Case UT
                             Case Globals.Player, Globals.Recorder, Globals.RenderM, Globals.RenderW
                                 If OldUsr.Length >= 16 Then DBExecute("DROP USER '" & Globals.DBs(OldUsr.Substring(0, 16)) & "'@'%';", "")
                                 If DBExecute("GRANT SELECT,UPDATE,INSERT,DELETE ON lorbefen.* TO '" & Globals.DBs(Usr.Substring(0, 16)) & "'@'%' IDENTIFIED BY '" & Globals.DBs(Pwd.Substring(0, 16)) & "';", "") = 0 Then Err = ", could not create database User!"
                         End Select
-                        If PlayState.Text = "Live" Then DBExecute("UPDATE custsite SET IsLive=1 WHERE SID=" & PID & ";", "")
+                        If PlayState.Text = "Live" Then DBExecute("UPDATE custsite SET IsLive=1 WHERE SID=" & SID & ";", "")
                         If (PlayTypeGet.Contains("Device")) And Globals.DbHost = Globals.MainDB Then PlayUnitListDB(NPID, Val(PlayScreenNo.Text))
                         PlayListFillList(NPID)
                         SelectUpdate("Play")

@@ -154,18 +154,18 @@ Partial Public Class MainWindow
     Private Sub PlayModsList_MouseDoubleClick(sender As Object, e As MouseButtonEventArgs) Handles PlayModsList.MouseDoubleClick
         If PlayModsList.SelectedItem Is Nothing Then Exit Sub
         Dim MID As Long = Val(GetDataColumn(PlayModsList.SelectedItem, 0, "0"))
-        Dim MPN As String = GetDataColumn(PlayModsList.SelectedItem, 1, "No title")
+        Dim TaskTitle As String = GetDataColumn(PlayModsList.SelectedItem, 1, "No title")
         Dim Log As String = GetDataColumn(PlayModsList.SelectedItem, 4)
         ' Render tasks and command logs are kept on the main database only.
         If Globals.DbHost = Globals.MainDB Then
             Dim DT As DataTable = PlayDBTable("SELECT mods.RTID,rendertask.RTStatus,mods.ErrLog FROM mods LEFT JOIN rendertask ON mods.RTID = rendertask.RTID WHERE mods.MID=@MID;", "@MID", MID)
             If DT.Rows.Count > 0 Then
-                Dim RTVM As Long = Val(DT.Rows(0)(0).ToString)
+                Dim RTID As Long = Val(DT.Rows(0)(0).ToString)
                 Dim RTStatus As String = DT.Rows(0)(1).ToString
-                If RTVM > 0 And Not MPN.Contains("Cancelling Render Task") And (RTStatus = "Running" Or RTStatus = "Restarted" Or RTStatus = "Cancelling") Then
-                    If MsgBox("Cancel Command " & MPN & "?", MsgBoxStyle.Question + MsgBoxStyle.YesNo, "Cancel Command?") = MsgBoxResult.Yes Then
+                If RTID > 0 And Not TaskTitle.Contains("Cancelling Render Task") And (RTStatus = "Running" Or RTStatus = "Restarted" Or RTStatus = "Cancelling") Then
+                    If MsgBox("Cancel Command " & TaskTitle & "?", MsgBoxStyle.Question + MsgBoxStyle.YesNo, "Cancel Command?") = MsgBoxResult.Yes Then
                         TempSaveDBExecute(PlayDBCommand("UPDATE rendertask SET RTStatus='Cancelling' WHERE (RTStatus='Running' OR RTStatus='Waiting') AND MID=@MID;", "@MID", MID))
-                        TempSaveDBExecute(PlayDBCommand("INSERT INTO mods SET Type='MOD',Item=@Item,Command=@Command,PID=@PID;", "@Item", "RTCC" & RTVM, "@Command", "Cancelling Render Task " & MPN, "@PID", GetRendPID()))
+                        TempSaveDBExecute(PlayDBCommand("INSERT INTO mods SET Type='MOD',Item=@Item,Command=@Command,PID=@PID;", "@Item", "RTCC" & RTID, "@Command", "Cancelling Render Task " & TaskTitle, "@PID", GetRendPID()))
                         PlayRefreshMods()
                     End If
                     Exit Sub
@@ -173,7 +173,7 @@ Partial Public Class MainWindow
                 If DT.Rows(0)(2).ToString <> "" Then Log &= If(Log = "", "", vbCrLf & vbCrLf) & DT.Rows(0)(2).ToString
             End If
         End If
-        If Log <> "" Then ShowLogNow(MPN, Log, False)
+        If Log <> "" Then ShowLogNow(TaskTitle, Log, False)
     End Sub
 
 #End Region

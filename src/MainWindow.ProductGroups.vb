@@ -617,12 +617,12 @@ Partial Public Class MainWindow
                                     DBR = DBRead("SELECT schedule.PID FROM schedule WHERE CONCAT_WS('|','|',T00,T01,T02,T03,T04,T05,T06,T07,T08,T09,T10,T11,T12,T13,T14,T15,T16,T17,T18,T19,T20,T21,T22,T23,T24,T25,T26,T27,T28,T29,T30,T31,T32,T33,T34,T35,T36,T37,T38,T39,T40,T41,T42,T43,T44,T45,T46,T47,'|') Like '%|" & DID & "|%' GROUP BY schedule.PID;")
                                     If DBR IsNot Nothing Then
                                         Do While DBR.Read
-                                            Dim TID2 As Long = DBR.GetInt32(0)
+                                            Dim SchedPID As Long = DBR.GetInt32(0)
                                             ' Templates already found by ChangeFind are skipped.
                                             ' Otherwise each schedule PID adds its own entry,
                                             ' carried in the last field.
                                             If Not ChangeFind(TL2.ID, "TEMP") Then
-                                                TCIDList.Add(New ListClass(TL2.ID, TL2.Name, "", TL2.Type, TID2))
+                                                TCIDList.Add(New ListClass(TL2.ID, TL2.Name, "", TL2.Type, SchedPID))
                                             End If
                                         Loop
                                         DBR.Close()

@@ -70,11 +70,11 @@ Partial Public Class MainWindow
         For Each Item As ProductItem In ProdList.Items
             ' Each product's group comes from its own selector. The PGID argument only decides
             ' whether the order is saved.
-            Dim PPID As Long = GetID(Item.SelectedItem)
+            Dim ItemPGID As Long = GetID(Item.SelectedItem)
             If Item.PDID = -1 Then
                 'we have a new entry
                 SQL = "INSERT INTO product (CID,PDName,PDDetail,PGID,PDOrder) VALUES (" & CID & ",'"
-                SQL &= Globals.DBs(Item.Title) & "','" & Globals.DBs(Item.Detail) & "'," & PPID & "," & ProdList.Items.IndexOf(Item) & ");"
+                SQL &= Globals.DBs(Item.Title) & "','" & Globals.DBs(Item.Detail) & "'," & ItemPGID & "," & ProdList.Items.IndexOf(Item) & ");"
                 If DBExecute(SQL) <> 0 Then
                     ' Globals.DBLID still holds the new product's PDID here and must be read
                     ' before any other DBExecute, because every call resets it to -1 and then
@@ -90,7 +90,7 @@ Partial Public Class MainWindow
                 OK = True
             Else
                 'we have an existing entry
-                Dim TS As String = PPID & Globals.DBs(Item.Title & Item.Price1 & Item.Price2 & Item.Price3 & Item.Detail)
+                Dim TS As String = ItemPGID & Globals.DBs(Item.Title & Item.Price1 & Item.Price2 & Item.Price3 & Item.Detail)
                 SQLL = "SELECT CONCAT(product.PGID,product.PDName,productprice.PPPrice1,productprice.PPPrice2,productprice.PPPrice3,product.PDDetail,productprice.PPSoldOut"
                 ' PPSoldOut comes back from CONCAT as a digit, so the flag is appended as "1" or
                 ' "0" to compare equal.
@@ -107,7 +107,7 @@ Partial Public Class MainWindow
                 SQLL &= ") FROM product INNER JOIN productprice ON product.PDID = productprice.PDID WHERE product.PDID=" & Item.PDID & " AND productprice.PPBCName='" & Globals.DBs(DefPriceBand) & "';"
                 'we have an existing entry that has changed so do an update
                 If DBReturnStr(SQLL) <> TS Then
-                    SQL = "UPDATE product Set CID=" & CID & ",PDName='" & Globals.DBs(Item.Title) & "',PDDetail='" & Globals.DBs(Item.Detail) & "',PGID=" & PPID
+                    SQL = "UPDATE product Set CID=" & CID & ",PDName='" & Globals.DBs(Item.Title) & "',PDDetail='" & Globals.DBs(Item.Detail) & "',PGID=" & ItemPGID
                     If PGID > 0 Then SQL &= ",PDOrder=" & ProdList.Items.IndexOf(Item)
                     SQL &= " WHERE PDID=" & Item.PDID & ";"
                     If DBExecute(SQL) <> 0 Then

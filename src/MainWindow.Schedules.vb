@@ -342,7 +342,7 @@ Partial Public Class MainWindow
             YN = MsgBox("Do you want to copy this Template to the Main DB?" & vbNewLine & "This does not check for Missing Content Files!", MsgBoxStyle.YesNo + MsgBoxStyle.Question, "Copy to Main DB?")
             If YN = MsgBoxResult.Yes Then
                 TCID = GetID(CType(TempCID.SelectedItem, ListClass))
-                Dim OrigID As String = Globals.DbHost
+                Dim OrigHost As String = Globals.DbHost
                 STLog.Text = "Connecting to Main DB ..."
                 TempEnable(False)
                 If DBConnect(Globals.MainDB) Then
@@ -364,7 +364,7 @@ Partial Public Class MainWindow
                     End If
                     Globals.DBTryClose()
                     If CopyOK Then STLog.Text = "Template Copied to Main DB" Else STLog.Text = "Template FAILED to copy to Main DB!"
-                    Globals.DbHost = OrigID : DBConnect(Globals.DbHost)
+                    Globals.DbHost = OrigHost : DBConnect(Globals.DbHost)
                 Else
                     MsgBox("Cannot Copy Template to Main DB, Cannot Connect to Main DB!", MsgBoxStyle.Exclamation, "Copy Failed!")
                 End If

@@ -15,7 +15,7 @@ Partial Public Class MainWindow
     Public Property AccessContent As Boolean = False        'User can view content
     Public Property ULID As Int64 = 0                       'User Login ID
 
-    Private Property NotScroll As Boolean = False           'Stops TextHist readin while playing
+    Private Property NotScroll As Boolean = False           'True when the left press began inside the viewport, not on a scrollbar
 
     ''' <summary>
     ''' Shared by the LOGIN, SELPLAY and LOADTEMP jobs, with BGEnd telling them apart.

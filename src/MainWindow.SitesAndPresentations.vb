@@ -324,7 +324,7 @@ Partial Public Class MainWindow
                 Application.Current.Properties("ListCheck") = "NO"
                 Dim DL As New InputList
                 Dim RCList As String = ""
-                Dim RCID As String = "DIRD"
+                Dim RenderCode As String = "DIRD"
                 DL.Title = "Do you want to Create Content?"
                 DL.ListLabel.Content = "Create Content"
                 DL.Yes.ToolTip = "Create Content"
@@ -347,13 +347,13 @@ Partial Public Class MainWindow
                 DL.ShowDialog()
                 If Application.Current.Properties("ListResult") = "YES" Then
                     If Application.Current.Properties("ListCheck") = "YES" Then
-                        RCID = "DIRF"
+                        RenderCode = "DIRF"
                     End If
                     ' Item is the render code plus the presentation ID, so presentation 57 gives
                     ' "DIRD57", or "DIRF57" when forced. The job goes to the player chosen in
                     ' SelPlay, and the background start runs only if the insert succeeds.
-                    If DBExecute("INSERT INTO mods SET Type='MOD',Command='Creating Presentation " & Globals.DBs(DigiList.SelectedItem.Name) & "',Item='" & RCID & DigiList.SelectedItem.ID & "',PID=" & SelPlay.SelectedItem.ID & ";", "") Then
-                        RPBW_Start(Globals.DBLID, "Creating Presentation " & DigiList.SelectedItem.Name, RCID, SelPlay.SelectedItem.ID)
+                    If DBExecute("INSERT INTO mods SET Type='MOD',Command='Creating Presentation " & Globals.DBs(DigiList.SelectedItem.Name) & "',Item='" & RenderCode & DigiList.SelectedItem.ID & "',PID=" & SelPlay.SelectedItem.ID & ";", "") Then
+                        RPBW_Start(Globals.DBLID, "Creating Presentation " & DigiList.SelectedItem.Name, RenderCode, SelPlay.SelectedItem.ID)
                     End If
                 End If
             End If

@@ -191,41 +191,41 @@ Partial Public Class MainWindow
 
     Private Sub SystRendTask_MouseDoubleClick(ByVal sender As Object, ByVal e As MouseButtonEventArgs) Handles SystRendTask.MouseDoubleClick
 
-        Dim RTID As Long
+        Dim TaskMID As Long
         Dim RTStatus As String
-        Dim MPN As String
-        Dim RTVM As Long
+        Dim TaskTitle As String
+        Dim RTID As Long
 
         If SystRendTask.SelectedItem Is Nothing Then Exit Sub
         Dim SystRendTaskRow As DataRowView = SystRendTask.SelectedItem
-        RTID = 0
+        TaskMID = 0
         RTStatus = ""
-        MPN = "No title"
+        TaskTitle = "No title"
         If Not String.IsNullOrEmpty(SystRendTaskRow(0).ToString()) Then
-            RTID = SystRendTaskRow(1).ToString()
+            TaskMID = SystRendTaskRow(1).ToString()
         End If
-        If RTID > 0 Then
-            RTVM = DBReturn("SELECT RTID FROM mods WHERE MID=" & RTID)
+        If TaskMID > 0 Then
+            RTID = DBReturn("SELECT RTID FROM mods WHERE MID=" & TaskMID)
             ' Goes on only when mods returns a positive RTID; that value names the cancel record
             ' written below.
-            If RTVM > 0 Then
+            If RTID > 0 Then
                 If Not String.IsNullOrEmpty(SystRendTaskRow(5).ToString()) Then
                     RTStatus = SystRendTaskRow(5).ToString()
                 End If
                 If Not String.IsNullOrEmpty(SystRendTaskRow(6).ToString()) Then
-                    MPN = SystRendTaskRow(6).ToString()
+                    TaskTitle = SystRendTaskRow(6).ToString()
                 End If
                 ' A row whose title already names a cancel command is never offered for
                 ' cancelling.
-                If Not MPN.Contains("Cancelling Render Task") Then
+                If Not TaskTitle.Contains("Cancelling Render Task") Then
                     If RTStatus = "Running" Or RTStatus = "Restarted" Or RTStatus = "Cancelling" Then
-                        If MsgBox("Cancel Command " & MPN & "?", MsgBoxStyle.Question + MsgBoxStyle.YesNo, "Cancel Command?") = MsgBoxResult.Yes Then
+                        If MsgBox("Cancel Command " & TaskTitle & "?", MsgBoxStyle.Question + MsgBoxStyle.YesNo, "Cancel Command?") = MsgBoxResult.Yes Then
                             ' Only rows still Running or Waiting move to Cancelling, so repeating
                             ' the command changes no other status.
-                            DBExecute("UPDATE rendertask SET RTStatus='Cancelling' WHERE (RTStatus='Running' OR RTStatus='Waiting') AND MID=" & RTID, "")
+                            DBExecute("UPDATE rendertask SET RTStatus='Cancelling' WHERE (RTStatus='Running' OR RTStatus='Waiting') AND MID=" & TaskMID, "")
                             ' The title is escaped because it is placed inside a quoted SQL
                             ' string.
-                            DBExecute("INSERT INTO mods SET Type='MOD',Item='RTCC" & RTVM & "',Command='Cancelling Render Task " & MySqlHelper.EscapeString(MPN) & "',PID=" & GetRendPID() & ";", "")
+                            DBExecute("INSERT INTO mods SET Type='MOD',Item='RTCC" & RTID & "',Command='Cancelling Render Task " & MySqlHelper.EscapeString(TaskTitle) & "',PID=" & GetRendPID() & ";", "")
                             SystRendTaskRefresh_Click(Nothing, Nothing)
                         End If
                     End If

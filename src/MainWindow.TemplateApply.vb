@@ -46,7 +46,7 @@ Partial Public Class MainWindow
         End If
 
         ' Companies with ID 1 or lower are exempt, which lets company 1 names begin with # or ~.
-        If IsNonAlpha(Mid(TempName.Text, 1, 1)) And GetID(TempCID.SelectedItem) > 1 Then
+        If IsNonAlphanumeric(Mid(TempName.Text, 1, 1)) And GetID(TempCID.SelectedItem) > 1 Then
             ErControl = "TempName"
             ErMsg = "First character must be A-Z or 0-9 only!"
         End If

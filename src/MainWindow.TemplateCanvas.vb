@@ -336,8 +336,8 @@ Partial Public Class MainWindow
         ' Tool mode is dropped only if focus was lost with the pointer outside the canvas
         ' viewport. Clicks inside the canvas keep the mode.
         If TempTB.Tag <> "" Then
-            Dim IsOver As Point = Mouse.GetPosition(TempScroll)
-            If IsOver.X > 0 And IsOver.X < TempScroll.ActualWidth And IsOver.Y > 0 And IsOver.Y < TempScroll.ActualHeight Then
+            Dim MousePos As Point = Mouse.GetPosition(TempScroll)
+            If MousePos.X > 0 And MousePos.X < TempScroll.ActualWidth And MousePos.Y > 0 And MousePos.Y < TempScroll.ActualHeight Then
             Else
                 TempTB.Tag = ""
                 STLog.Text = ""
@@ -422,18 +422,18 @@ Partial Public Class MainWindow
     End Sub
 
     Private Sub TempScroll_MouseMove(sender As Object, e As MouseEventArgs) Handles TempScroll.MouseMove
-        Dim IsOver As Point = e.GetPosition(TempScroll)
+        Dim MousePos As Point = e.GetPosition(TempScroll)
         ' While dragging, the view creeps by 1 pixel per mouse move when the pointer is within 15
         ' pixels of a viewport edge. It only does this when the press started inside the viewport,
         ' not on a scrollbar.
         If e.LeftButton = MouseButtonState.Pressed And NotScroll Then
             If TempScroll.ComputedHorizontalScrollBarVisibility = Visibility.Visible Then
-                If IsOver.X < 15 Then TempScroll.ScrollToHorizontalOffset(TempScroll.HorizontalOffset - 1)
-                If IsOver.X > (TempScroll.ViewportWidth - 15) And IsOver.X < TempScroll.ViewportWidth Then TempScroll.ScrollToHorizontalOffset(TempScroll.HorizontalOffset + 1)
+                If MousePos.X < 15 Then TempScroll.ScrollToHorizontalOffset(TempScroll.HorizontalOffset - 1)
+                If MousePos.X > (TempScroll.ViewportWidth - 15) And MousePos.X < TempScroll.ViewportWidth Then TempScroll.ScrollToHorizontalOffset(TempScroll.HorizontalOffset + 1)
             End If
             If TempScroll.ComputedVerticalScrollBarVisibility = Visibility.Visible Then
-                If IsOver.Y < 15 Then TempScroll.ScrollToVerticalOffset(TempScroll.VerticalOffset - 1)
-                If IsOver.Y > (TempScroll.ViewportHeight - 15) And IsOver.Y < TempScroll.ViewportHeight Then TempScroll.ScrollToVerticalOffset(TempScroll.VerticalOffset + 1)
+                If MousePos.Y < 15 Then TempScroll.ScrollToVerticalOffset(TempScroll.VerticalOffset - 1)
+                If MousePos.Y > (TempScroll.ViewportHeight - 15) And MousePos.Y < TempScroll.ViewportHeight Then TempScroll.ScrollToVerticalOffset(TempScroll.VerticalOffset + 1)
             End If
         End If
     End Sub
@@ -443,9 +443,9 @@ Partial Public Class MainWindow
     End Sub
 
     Private Sub TempScroll_PreviewMouseLeftButtonDown(sender As Object, e As MouseButtonEventArgs) Handles TempScroll.PreviewMouseLeftButtonDown
-        Dim IsOver As Point = e.GetPosition(TempScroll)
+        Dim MousePos As Point = e.GetPosition(TempScroll)
         ' The viewport excludes the scrollbars, so a press on a scrollbar clears NotScroll.
-        If IsOver.X < TempScroll.ViewportWidth And IsOver.Y < TempScroll.ViewportHeight Then
+        If MousePos.X < TempScroll.ViewportWidth And MousePos.Y < TempScroll.ViewportHeight Then
             NotScroll = True
         Else
             NotScroll = False
@@ -459,7 +459,7 @@ Partial Public Class MainWindow
     ''' 150 scrolls by 60 pixels.
     ''' </summary>
     Private Sub TempScroll_PreviewMouseWheel(sender As Object, e As MouseWheelEventArgs) Handles TempScroll.PreviewMouseWheel
-        Dim IsOver As Point = e.GetPosition(TempPaper)
+        Dim PosBefore As Point = e.GetPosition(TempPaper)
         If e.Delta > 0 Then
             TempZoom.Value += 5
             TempZoom_UpdateValue()
@@ -471,12 +471,12 @@ Partial Public Class MainWindow
         ' The new zoom must be laid out before the second measurement, or both positions come out
         ' the same.
         TempScroll.UpdateLayout()
-        Dim IsOver2 As Point = e.GetPosition(TempPaper)
+        Dim PosAfter As Point = e.GetPosition(TempPaper)
         If TempScroll.ComputedHorizontalScrollBarVisibility = Visibility.Visible Then
-            TempScroll.ScrollToHorizontalOffset(TempScroll.HorizontalOffset - ((IsOver2.X - IsOver.X) * (TempZoom.Value / 100)))
+            TempScroll.ScrollToHorizontalOffset(TempScroll.HorizontalOffset - ((PosAfter.X - PosBefore.X) * (TempZoom.Value / 100)))
         End If
         If TempScroll.ComputedVerticalScrollBarVisibility = Visibility.Visible Then
-            TempScroll.ScrollToVerticalOffset(TempScroll.VerticalOffset - ((IsOver2.Y - IsOver.Y) * (TempZoom.Value / 100)))
+            TempScroll.ScrollToVerticalOffset(TempScroll.VerticalOffset - ((PosAfter.Y - PosBefore.Y) * (TempZoom.Value / 100)))
         End If
         e.Handled = True
     End Sub

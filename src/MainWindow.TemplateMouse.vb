@@ -164,8 +164,8 @@ Partial Public Class MainWindow
                 End If
 
                 If TCRdir < 4 And TCResize.ActualHeight - Diff.Y > 3 Then
-                    Dim MLeft As Double = 1 - ((Obj.GetValue(Canvas.TopProperty) - TP) / TCResize.ActualHeight)
-                    Obj.SetValue(Canvas.TopProperty, Obj.GetValue(Canvas.TopProperty) + (MLeft * Diff.Y))
+                    Dim MTop As Double = 1 - ((Obj.GetValue(Canvas.TopProperty) - TP) / TCResize.ActualHeight)
+                    Obj.SetValue(Canvas.TopProperty, Obj.GetValue(Canvas.TopProperty) + (MTop * Diff.Y))
                     grh = Obj.Height
                     Obj.Height = Obj.Height - (Obj.Height * (AVy - 1))
                 End If

@@ -137,11 +137,11 @@ Partial Public Class MainWindow
 
     End Sub
 
-    Private Function IsNonAlpha(Txt As Char) As Boolean
+    Private Function IsNonAlphanumeric(Txt As Char) As Boolean
 
-        IsNonAlpha = True
+        IsNonAlphanumeric = True
         Dim Ch As Integer = Asc(Txt)
-        If (Ch >= 48 AndAlso Ch <= 57) OrElse (Ch >= 65 AndAlso Ch <= 90) OrElse (Ch >= 97 AndAlso Ch <= 122) Then IsNonAlpha = False
+        If (Ch >= 48 AndAlso Ch <= 57) OrElse (Ch >= 65 AndAlso Ch <= 90) OrElse (Ch >= 97 AndAlso Ch <= 122) Then IsNonAlphanumeric = False
 
     End Function
 
@@ -183,21 +183,20 @@ Partial Public Class MainWindow
 
     Private Function MeasureString(Txt As String, FontName As String, FontSize As Double, FontStyle As String, FontWeight As String) As Point
 
-        Dim formattedText As New TextBlock With {
+        Dim MeasureBlock As New TextBlock With {
             .FontFamily = New FontFamily(FontName),
             .FontSize = FontSize,
             .FontStyle = DirectCast(New FontStyleConverter().ConvertFromString(FontStyle), FontStyle),
             .FontWeight = DirectCast(New FontWeightConverter().ConvertFromString(FontWeight), FontWeight)
         }
-        formattedText.Text = Txt
-        formattedText.TextWrapping = TextWrapping.Wrap
+        MeasureBlock.Text = Txt
+        MeasureBlock.TextWrapping = TextWrapping.Wrap
 
         Dim RetVal As New Point
-        Dim TextrW1 = formattedText
-        TextrW1.Measure(New Size(Double.PositiveInfinity, Double.PositiveInfinity))
-        TextrW1.Arrange(New Rect(TextrW1.DesiredSize))
-        RetVal.X = TextrW1.ActualWidth
-        RetVal.Y = TextrW1.ActualHeight
+        MeasureBlock.Measure(New Size(Double.PositiveInfinity, Double.PositiveInfinity))
+        MeasureBlock.Arrange(New Rect(MeasureBlock.DesiredSize))
+        RetVal.X = MeasureBlock.ActualWidth
+        RetVal.Y = MeasureBlock.ActualHeight
         Return RetVal
 
     End Function

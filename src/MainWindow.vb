@@ -17,7 +17,7 @@ Partial Public Class MainWindow
         Dim ListD As New List(Of ListClass)
         Dim ListDF As New List(Of ListClass)
         Dim DBD As MySqlDataReader
-        Dim CID As Boolean
+        Dim AddPlayer As Boolean
         Select Case SelPlay.SelectedItem.Type
             Case Globals.DeviceRend
                 ' CONCAT_WS skips NULL slots and starts the string with "||", so every filled
@@ -36,16 +36,16 @@ Partial Public Class MainWindow
                             ' A player counts as affected when this presentation's ID appears
                             ' between "|" marks in its schedule string.
                             If (Dev.Data & "|").Contains("|" & DigiD.ID & "|") Then
-                                CID = True
+                                AddPlayer = True
                                 ' Each player goes into ListDF only once, however many of the
                                 ' listed presentations it schedules.
                                 For Each DevF As ListClass In ListDF
                                     If DevF.ID = Dev.ID Then
-                                        CID = False
+                                        AddPlayer = False
                                         Exit For
                                     End If
                                 Next
-                                If CID = True Then
+                                If AddPlayer = True Then
                                     ListDF.Add(New ListClass(Dev.ID, Dev.Name))
                                 End If
                             End If
