@@ -223,13 +223,13 @@ Module Globals
                 Using MSc As New MySqlConnection(DbConnectionString)
                     Try
                         MSc.Open()
-                        Dim DBBeg As Object = New MySqlCommand(SelTxt, MSc).ExecuteScalar()
-                        If DBBeg Is Nothing Then
+                        Dim Scalar As Object = New MySqlCommand(SelTxt, MSc).ExecuteScalar()
+                        If Scalar Is Nothing Then
                             DBReturnStrDo = ""
-                        ElseIf IsDBNull(DBBeg) Then
+                        ElseIf IsDBNull(Scalar) Then
                             DBReturnStrDo = ""
                         Else
-                            DBReturnStrDo = DBBeg.ToString
+                            DBReturnStrDo = Scalar.ToString
                         End If
                         MSc.Close()
                     Catch ex As Exception

@@ -142,16 +142,16 @@ Partial Public Class MainWindow
                                 Dim ck As Boolean = cDR.GetBoolean(7)
                                 If ck <> PlayOnStop.IsChecked Then res = True
                                 If Val(cDR.GetValue(11)) <> GetID(PlaySID.SelectedItem) Then res = True
-                                Dim dzv As String = ""
+                                Dim RebootTime As String = ""
                                 ' An empty stored reboot time means no reboot. When a reboot is
                                 ' set but no hour or minute is picked, 04 and 00 are filled in
                                 ' before comparing.
                                 If PlayNoReboot.IsChecked = False Then
                                     If PlayRebootH.SelectedIndex = -1 Then PlayRebootH.Text = "04"
                                     If PlayRebootM.SelectedIndex = -1 Then PlayRebootM.Text = "00"
-                                    dzv = PlayRebootH.SelectedItem.ToString & ":" & PlayRebootM.SelectedItem.ToString
+                                    RebootTime = PlayRebootH.SelectedItem.ToString & ":" & PlayRebootM.SelectedItem.ToString
                                 End If
-                                If cDR.GetValue(13).ToString <> dzv Then res = True
+                                If cDR.GetValue(13).ToString <> RebootTime Then res = True
                                 If cDR.GetString(14).ToString <> PlayGetScreens() Then res = True
                                 If cDR.GetInt16(15) <> PTGet(PlayTypeGet()) Then res = True
                                 ' State and Hardware are compared only when the row has more than

@@ -180,12 +180,12 @@ Partial Public Class MainWindow
                 If PGroup > 0 Then
                     If MsgBox("Do you want to create a Product based on this Text?", MsgBoxStyle.YesNo + MsgBoxStyle.Question, "Create Product?") = MsgBoxResult.Yes Then
                         Dim IL As String = ""
-                        Dim HITeV As Boolean = False
-                        Dim ittN As String = ""
-                        Dim ittS As Double = 0
-                        Dim ittY As String = ""
-                        Dim ittW As String = ""
-                        Dim ittF As Brush = Brushes.White
+                        Dim GotSampleFont As Boolean = False
+                        Dim SampleFont As String = ""
+                        Dim SampleSize As Double = 0
+                        Dim SampleStyle As String = ""
+                        Dim SampleWeight As String = ""
+                        Dim SampleBrush As Brush = Brushes.White
                         For N As Integer = 0 To 4
                             If ColNN(N).Length > 0 Then
                                 ' This finds the first occurrence of the sample inside one text
@@ -196,13 +196,13 @@ Partial Public Class MainWindow
                                     Dim TP As TextPointer = TRK.Start
                                     ' Font, size, style, weight and colour come from the first
                                     ' sample found. Later columns only add alignment and position.
-                                    If Not HITeV Then
-                                        ittN = TRK.GetPropertyValue(Documents.FlowDocument.FontFamilyProperty).ToString()
-                                        ittS = TRK.GetPropertyValue(Documents.FlowDocument.FontSizeProperty)
-                                        ittY = TRK.GetPropertyValue(Documents.FlowDocument.FontStyleProperty).ToString()
-                                        ittW = TRK.GetPropertyValue(Documents.FlowDocument.FontWeightProperty).ToString()
-                                        ittF = TRK.GetPropertyValue(Documents.TextElement.ForegroundProperty)
-                                        HITeV = True
+                                    If Not GotSampleFont Then
+                                        SampleFont = TRK.GetPropertyValue(Documents.FlowDocument.FontFamilyProperty).ToString()
+                                        SampleSize = TRK.GetPropertyValue(Documents.FlowDocument.FontSizeProperty)
+                                        SampleStyle = TRK.GetPropertyValue(Documents.FlowDocument.FontStyleProperty).ToString()
+                                        SampleWeight = TRK.GetPropertyValue(Documents.FlowDocument.FontWeightProperty).ToString()
+                                        SampleBrush = TRK.GetPropertyValue(Documents.TextElement.ForegroundProperty)
+                                        GotSampleFont = True
                                     End If
                                     ' This takes the first letter of TextAlignment, so Left,
                                     ' Right, Center and Justify become L, R, C and J. A sample not
@@ -242,19 +242,19 @@ Partial Public Class MainWindow
                         Dim Na As String = Replace(TempGetNN("Product"), " ", "")
                         Dim Obj As ObjectControl = New ObjectControl(-1, "Product " & Application.Current.Properties("PGName"), Na, "", "", "None")
                         Obj.AllowDrop = True
-                        Dim NP As Product = DoProduct(Na, Rich.GetValue(Canvas.LeftProperty) - 2, Rich.GetValue(Canvas.TopProperty), Rich.Width, Rich.Height, 1, Rich.Background, ittF)
+                        Dim NP As Product = DoProduct(Na, Rich.GetValue(Canvas.LeftProperty) - 2, Rich.GetValue(Canvas.TopProperty), Rich.Width, Rich.Height, 1, Rich.Background, SampleBrush)
                         If NP Is Nothing Then
                             STLog.Text = "Cannot create Product from Text!"
                             Exit Sub
                         End If
-                        NP.FontFamily = New FontFamily(ittN)
-                        NP.FontSize = ittS
-                        NP.FontStyle = New FontStyleConverter().ConvertFromString(ittY)
-                        NP.FontWeight = New FontWeightConverter().ConvertFromString(ittW)
+                        NP.FontFamily = New FontFamily(SampleFont)
+                        NP.FontSize = SampleSize
+                        NP.FontStyle = New FontStyleConverter().ConvertFromString(SampleStyle)
+                        NP.FontWeight = New FontWeightConverter().ConvertFromString(SampleWeight)
                         NP.BorderBrush = Rich.BorderBrush
                         NP.BorderThickness = Rich.BorderThickness
                         ' The row height is the measured height of "0" in the captured font.
-                        NP.ItemHeight = MeasureString("0", ittN, ittS, ittY, ittW).Y
+                        NP.ItemHeight = MeasureString("0", SampleFont, SampleSize, SampleStyle, SampleWeight).Y
                         ' Substring(1) drops the leading "|", which leaves "PT12L|P1140R".
                         NP.ItemLayout = IL.Substring(1)
                         ' This needs an item to be selected in TempObject.

@@ -85,14 +85,14 @@ Partial Public Class MainWindow
                         Case "image", "video"
                             If CheckIsZFolder(TempS.Source, ClientZF) Then CheckProtected.Add(New ObjectControl(TempS.ID, TempS.ObjName, TempS.Type, ZFolderIs, ZFileIs, "Source"))
                         Case "switcher"
-                            Dim Sli As String = ""
+                            Dim ProtectedFiles As String = ""
                             For Each SVal In TempS.Source.Split("|")
-                                If CheckIsZFolder(SVal, ClientZF) Then Sli &= "|" & ZFolderIs & "\" & ZFileIs
+                                If CheckIsZFolder(SVal, ClientZF) Then ProtectedFiles &= "|" & ZFolderIs & "\" & ZFileIs
                             Next
                             ' Switcher entries keep an empty Lock and put every "folder\file" pair
                             ' in EffectLock, joined by "|". Substring(1) drops the leading
                             ' separator, so "|A\x.jpg|B\y.mp4" becomes "A\x.jpg|B\y.mp4".
-                            If Sli.Length > 0 Then CheckProtected.Add(New ObjectControl(TempS.ID, TempS.ObjName, TempS.Type, "", Sli.Substring(1), "Switcher"))
+                            If ProtectedFiles.Length > 0 Then CheckProtected.Add(New ObjectControl(TempS.ID, TempS.ObjName, TempS.Type, "", ProtectedFiles.Substring(1), "Switcher"))
                         Case "box", "ellipse", "polygon", "star", "arrow"
                             If CheckIsZFolder(chk.Fill, ClientZF) Then CheckProtected.Add(New ObjectControl(TempS.ID, TempS.ObjName, TempS.Type, ZFolderIs, ZFileIs, "Fill"))
                             If CheckIsZFolder(chk.Stroke, ClientZF) Then CheckProtected.Add(New ObjectControl(TempS.ID, TempS.ObjName, TempS.Type, ZFolderIs, ZFileIs, "Stroke"))
@@ -305,23 +305,23 @@ Partial Public Class MainWindow
 
             Else
 
-                Dim TCb As TextBlock = TempList.SelectedItem
+                Dim SelTemplate As TextBlock = TempList.SelectedItem
                 Dim TC As MySqlDataReader = DBRead("SELECT TID,Name FROM template WHERE CID=" & SetCID & " AND Name='" & Globals.DBs(TempName.Text) & "'")
-                Dim TCa As Boolean = False
+                Dim NameFree As Boolean = False
 
                 ' Editing is allowed when no template in this company has the name, or when the
                 ' one found is the selected template itself.
                 If TC Is Nothing Then
-                    TCa = True
+                    NameFree = True
                 Else
                     TC.Read()
-                    If Val(TC.GetValue(0)) = TCb.Tag Then TCa = True
+                    If Val(TC.GetValue(0)) = SelTemplate.Tag Then NameFree = True
                     TC.Close()
                 End If
 
-                If TCa = True Then
+                If NameFree = True Then
 
-                    SetID = TCb.Tag
+                    SetID = SelTemplate.Tag
 
                     Dim SRC = DBGetBrushCheck("BackGround", TempCanvas.Background, 1)
 

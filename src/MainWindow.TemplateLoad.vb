@@ -79,7 +79,7 @@ Partial Public Class MainWindow
         STComboAdd("TEMPLOAD", "Loading Template, please wait ...")
         Me.TempObject.Visibility = Visibility.Hidden
         Dim OL As New List(Of Long)
-        Dim RTOTL As Integer = 0
+        Dim LoadedCount As Integer = 0
         ' All OIDs are collected and the reader closed before any object loads, because each
         ' object load runs its own queries.
         Dim DR As MySqlDataReader = DBRead("SELECT OID FROM tempobject WHERE TID=" & TID & " ORDER BY OLevel;")
@@ -108,8 +108,8 @@ Partial Public Class MainWindow
                 End If
                 ' Only objects that loaded are counted, so after a failure the progress stops
                 ' short of OL.Count.
-                RTOTL = RTOTL + 1
-                STComboUpdate("TEMPLOAD", RTOTL, OL.Count, "", "", False)
+                LoadedCount = LoadedCount + 1
+                STComboUpdate("TEMPLOAD", LoadedCount, OL.Count, "", "", False)
             End If
         Next
         ' TempLoadErr collects failures from every level, including nested groups, and is shown

@@ -75,11 +75,11 @@ Partial Public Class MainWindow
             ' assignments are not applied back to the text.
             CancelObjectUpdates = True
             FontFamilyV.Text = textRange.GetPropertyValue(FlowDocument.FontFamilyProperty).ToString
-            Dim DummyI As Long
+            Dim WholeSize As Long
             ' A mixed selection returns an unset value, and Val turns that into 0. The assignment
             ' to Long rounds, so 20.5 becomes 20 and 21.5 becomes 22.
-            DummyI = Val(textRange.GetPropertyValue(FlowDocument.FontSizeProperty).ToString)
-            FontSizeV.Value = DummyI.ToString
+            WholeSize = Val(textRange.GetPropertyValue(FlowDocument.FontSizeProperty).ToString)
+            FontSizeV.Value = WholeSize.ToString
             FontStyleV.Text = textRange.GetPropertyValue(FlowDocument.FontStyleProperty).ToString
             FontWeightV.Text = textRange.GetPropertyValue(FlowDocument.FontWeightProperty).ToString
             TextJustV.Text = textRange.GetPropertyValue(FlowDocument.TextAlignmentProperty).ToString

@@ -78,7 +78,7 @@ Partial Public Class MainWindow
 
         ' This stamp marks every object saved in this pass. TempSaveDBDelete later removes any row
         ' whose Updated value differs, so all saves in one pass must share it.
-        Dim TSUp As String = Globals.UName & Format(Now, "yyyyMMddHHmmss"), C As Object, Num As Long = 0
+        Dim SaveStamp As String = Globals.UName & Format(Now, "yyyyMMddHHmmss"), C As Object, Num As Long = 0
         FontsCopy.Clear()
         For Each OC In TempObject.Items
             C = TempCanvas.FindName(OC.Type)
@@ -86,11 +86,11 @@ Partial Public Class MainWindow
             If TempApp.Tag = "ADD" Then
                 OC.ID = -1
             End If
-            TempSaveDBObject(C, OC, TID, TSUp, Num) 'Checks if shape changes
+            TempSaveDBObject(C, OC, TID, SaveStamp, Num) 'Checks if shape changes
             Num += 1
             STComboUpdate("TEMPSAVE", Num, TempObject.Items.Count, "", "", False)
         Next
-        TempSaveDBDelete(TID, TSUp) 'Removes deleted objects and checks effects, and checks for groups that need to be moved
+        TempSaveDBDelete(TID, SaveStamp) 'Removes deleted objects and checks effects, and checks for groups that need to be moved
 
         If FontsCopy.Count > 0 Then
             FontsSave()

@@ -482,20 +482,20 @@ Partial Public Class MainWindow
 
     Private Sub SwitcherAdd(SW As SlideShow, Files As String, Width As Double, Height As Double)
 
-        Dim FiFi As Object = Nothing
+        Dim FirstSlide As Object = Nothing
         Dim ZLevel As Integer = (Files.Split("|")).Count
         For Each FL In Files.Split("|")
             If FindExt(FL, ".BMP.GIF.GIFF.JPG.JPEG.PNG.TIFF") Then
                 SW.Add(SwitcherAddImage(FL, ZLevel, Width, Height, SW.Stretch))
-                If FiFi Is Nothing Then FiFi = SwitcherAddImage(FL, 0, Width, Height, SW.Stretch)
+                If FirstSlide Is Nothing Then FirstSlide = SwitcherAddImage(FL, 0, Width, Height, SW.Stretch)
             End If
             If FindExt(FL, ".AVI.MOV.MPG.MPEG.MP4.WMV") Then
                 SW.Add(SwitcherAddVideo(FL, ZLevel, Width, Height, SW.Stretch))
-                If FiFi Is Nothing Then FiFi = SwitcherAddVideo(FL, 0, Width, Height, SW.Stretch)
+                If FirstSlide Is Nothing Then FirstSlide = SwitcherAddVideo(FL, 0, Width, Height, SW.Stretch)
             End If
             ZLevel -= 1
         Next
-        SW.Add(FiFi)
+        SW.Add(FirstSlide)
 
     End Sub
 
