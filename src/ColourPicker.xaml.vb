@@ -76,8 +76,8 @@ Public Class ColourPickerControl
             LB.VerticalAlignment = Windows.VerticalAlignment.Top
             LB.BorderBrush = System.Windows.Media.Brushes.Black
             LB.BorderThickness = New System.Windows.Thickness(1)
-            LB.Background = BrushConverter.ConvertFromString(C.Name.ToString)
-            LB.ToolTip = C.Name.ToString
+            LB.Background = BrushConverter.ConvertFromString(C.Name)
+            LB.ToolTip = C.Name
             LB.Width = 19
             LB.Height = 19
             LB.SetValue(Canvas.ZIndexProperty, 0)

@@ -270,7 +270,7 @@ Public Class EditRTB
         ' A mixed-size selection yields an unset value whose text Val reads as 0, so the size box
         ' shows 0. Storing into a Long rounds half to even, e.g. 12.5 shows 12 and 13.5 shows 14.
         Dim fSize As Long = Val(selectRange.GetPropertyValue(Documents.FlowDocument.FontSizeProperty).ToString)
-        FontSizeV.Value = CDbl(fSize.ToString)
+        FontSizeV.Value = fSize
         FontStyleV.Text = selectRange.GetPropertyValue(Documents.FlowDocument.FontStyleProperty).ToString
         FontWeightV.Text = selectRange.GetPropertyValue(Documents.FlowDocument.FontWeightProperty).ToString
         TextJustV.Text = selectRange.GetPropertyValue(Documents.FlowDocument.TextAlignmentProperty).ToString

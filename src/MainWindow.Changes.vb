@@ -53,7 +53,7 @@ Partial Public Class MainWindow
 
     Private Sub ChangeAddHide(sender As Object, e As EventArgs)
         Dim HideTimer As DispatcherTimer = CType(sender, DispatcherTimer)
-        Dim AL As Alert = CType(Main.FindName(CStr(HideTimer.Tag & "Chan")), Alert)
+        Dim AL As Alert = CType(Main.FindName(HideTimer.Tag & "Chan"), Alert)
         If AL IsNot Nothing Then
             AL.Visibility = Visibility.Collapsed
         End If
@@ -157,20 +157,20 @@ Partial Public Class MainWindow
                         If Not ScheduleChanged Then
                             If DBExecute("INSERT INTO mods SET Type='MOD',Command='Updating Presentation " & Globals.DBs(Item.Name) & "',Item='" & Item.Type & Item.ID & "',PID=" & Item.Value & ";", "") <> 0 Then
                                 If RunTask Then
-                                    RPBW_Start(CInt(Globals.DBLID), "Updating Presentation " & Globals.DBs(Item.Name), Item.Type, Item.Value)
+                                    RPBW_Start(Globals.DBLID, "Updating Presentation " & Globals.DBs(Item.Name), Item.Type, Item.Value)
                                 End If
                             End If
                         End If
                     Case "SCHE", "SCHF"
                         If DBExecute("INSERT INTO mods SET Type='MOD',Command='Updating Schedule',Item='" & Item.Type & "',PID=" & Item.Value & ";", "") <> 0 Then
                             If RunTask Then
-                                RPBW_Start(CInt(Globals.DBLID), "Updating Schedule", Item.Type, Item.Value)
+                                RPBW_Start(Globals.DBLID, "Updating Schedule", Item.Type, Item.Value)
                             End If
                         End If
                     Case "TEMP"
                         If Not ScheduleChanged AndAlso DBExecute("INSERT INTO mods SET Type='MOD',Command='Updating Template " & Globals.DBs(Item.Name) & "',Item='" & Item.Type & Item.ID & "',PID=" & Item.Value & ";", "") <> 0 Then
                             If RunTask Then
-                                RPBW_Start(CInt(Globals.DBLID), "Updating Template " & Globals.DBs(Item.Name), Item.Type, Item.Value)
+                                RPBW_Start(Globals.DBLID, "Updating Template " & Globals.DBs(Item.Name), Item.Type, Item.Value)
                             End If
                         End If
                 End Select

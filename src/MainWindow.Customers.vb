@@ -529,8 +529,7 @@ Partial Public Class MainWindow
             Dim Cs As String = " LIKE '%" & Globals.DBs(SiteFilter.Text) & "%'"
             FillList("SiteList", "WHERE CID=" & GetID(CustList.SelectedItem) & " AND (Name" & Cs & " OR Add1" & Cs & " OR Add2" & Cs & " OR Add3" & Cs & " OR Add4" & Cs & " OR PostCode" & Cs & " OR Phone" & Cs & " OR Fax" & Cs & ")", SelID)
         Else
-            Dim Sto As String = "WHERE CID=" & GetID(CustList.SelectedItem)
-            FillList("SiteList", Sto, SelID)
+            FillList("SiteList", "WHERE CID=" & GetID(CustList.SelectedItem), SelID)
         End If
     End Sub
 

@@ -152,7 +152,7 @@ Partial Public Class MainWindow
                                     RebootTime = PlayRebootH.SelectedItem.ToString & ":" & PlayRebootM.SelectedItem.ToString
                                 End If
                                 If cDR.GetValue(13).ToString <> RebootTime Then res = True
-                                If cDR.GetString(14).ToString <> PlayGetScreens() Then res = True
+                                If cDR.GetString(14) <> PlayGetScreens() Then res = True
                                 If cDR.GetInt16(15) <> PTGet(PlayTypeGet()) Then res = True
                                 ' State and Hardware are compared only when the row has more than
                                 ' 17 columns.

@@ -104,8 +104,7 @@ Partial Public Class MainWindow
 
     Private Function BrushReplaceFile(BTxt As String, NFile As String) As String
         Dim BTArr() As String = BTxt.Split("|"c)
-        Dim NewTxt As String = BTArr(0) & "|" & BTArr(1) & "|" & BTArr(2) & "|" & BTArr(3) & "|" & New Uri(NFile).ToString
-        Return NewTxt
+        Return BTArr(0) & "|" & BTArr(1) & "|" & BTArr(2) & "|" & BTArr(3) & "|" & New Uri(NFile).ToString
     End Function
 
     Private Sub ContListEnd(sender As Object, e As System.ComponentModel.RunWorkerCompletedEventArgs)

@@ -395,7 +395,7 @@ Partial Public Class MainWindow
         ' relies on only Product selections reaching it.
         PTemp = CType(CurrentSelection, Product)
         ' The ID is read late-bound from the selected item and converted to Long.
-        PTemp.Group = CLng(CObj(SelectGroupV.SelectedItem).ID)
+        PTemp.Group = CLng(SelectGroupV.SelectedItem.ID)
         ' Existing children and the filter list are cleared before TempLoadProduct runs for the
         ' new group.
         PTemp.Children.Clear()

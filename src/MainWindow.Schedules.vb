@@ -143,7 +143,7 @@ Partial Public Class MainWindow
         Dim Day As Long
         Dim Row As Long = 0
         Dim Hr As Long
-        Dim PID As Long = GetID(CType(SchePlayList.SelectedItem, ListClass))
+        Dim PID As Long = GetID(SchePlayList.SelectedItem)
         Dim S, FS As String
         Dim X As Boolean = False
         Dim Blank As Boolean
@@ -341,7 +341,7 @@ Partial Public Class MainWindow
         If Not Globals.DbHost = Globals.MainDB And UCID = 1 And TempIsMain.Visibility <> Visibility.Visible Then
             YN = MsgBox("Do you want to copy this Template to the Main DB?" & vbNewLine & "This does not check for Missing Content Files!", MsgBoxStyle.YesNo + MsgBoxStyle.Question, "Copy to Main DB?")
             If YN = MsgBoxResult.Yes Then
-                TCID = GetID(CType(TempCID.SelectedItem, ListClass))
+                TCID = GetID(TempCID.SelectedItem)
                 Dim OrigHost As String = Globals.DbHost
                 STLog.Text = "Connecting to Main DB ..."
                 TempEnable(False)

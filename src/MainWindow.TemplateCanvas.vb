@@ -201,7 +201,7 @@ Partial Public Class MainWindow
         ' child 0 always stays.
         For I = TempCanvas.Children.Count - 1 To 1 Step -1
             Dim El As Object = TempCanvas.Children(I)
-            Select Case CStr(El.GetType.ToString)
+            Select Case El.GetType.ToString
                 Case "BraleTra.PictureControl"
                     El.Source = Nothing
                 Case "System.Windows.Controls.MediaElement"

@@ -79,7 +79,7 @@ Partial Public Class MainWindow
             ' A mixed selection returns an unset value, and Val turns that into 0. The assignment
             ' to Long rounds, so 20.5 becomes 20 and 21.5 becomes 22.
             WholeSize = Val(textRange.GetPropertyValue(FlowDocument.FontSizeProperty).ToString)
-            FontSizeV.Value = WholeSize.ToString
+            FontSizeV.Value = WholeSize
             FontStyleV.Text = textRange.GetPropertyValue(FlowDocument.FontStyleProperty).ToString
             FontWeightV.Text = textRange.GetPropertyValue(FlowDocument.FontWeightProperty).ToString
             TextJustV.Text = textRange.GetPropertyValue(FlowDocument.TextAlignmentProperty).ToString

@@ -400,7 +400,7 @@ Partial Public Class MainWindow
         If TCRsta = 1 Then
             TCRwd = Int(e.GetPosition(TCResize).X)
             TCRht = Int(e.GetPosition(TCResize).Y)
-            Dim BT = (CDbl(TCResize.BorderThickness.Left) + 1)
+            Dim BT = TCResize.BorderThickness.Left + 1
             ' A press strictly inside the box, more than border + 1 from every edge, starts a
             ' move, but only while something is selected.
             If TCRwd > BT And TCRht > BT And TCRwd < (TCResize.Width - BT) And TCRht < (TCResize.Height - BT) Then

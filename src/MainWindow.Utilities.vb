@@ -152,8 +152,7 @@ Partial Public Class MainWindow
         If Val(AccessLevel.Substring(8, 1)) > 0 Then
             If DbHost = MainDB Then
                 'See if this Playlist has something being sent to the Render machine
-                Dim CRID As Long = DBReturn("SELECT PID FROM playlist WHERE CID=" & CID & " AND MainControl<0")
-                If CRID > 0 Then FinalAnswer = True
+                If DBReturn("SELECT PID FROM playlist WHERE CID=" & CID & " AND MainControl<0") > 0 Then FinalAnswer = True
             End If
         End If
 
@@ -244,7 +243,7 @@ Partial Public Class MainWindow
     Private Sub PreviewTemplate(TID As Long)
 
         Try
-            Application.Current.Properties("Data") = CStr(DbHost)
+            Application.Current.Properties("Data") = DbHost
             Application.Current.Properties("User") = UName
             Application.Current.Properties("Pass") = UPass.Substring(0, 16)
             Application.Current.Properties("Temp") = TID

@@ -224,7 +224,7 @@ Partial Public Class MainWindow
         Else
             MsgBox(ErrOut, MsgBoxStyle.Critical, "Cannot Apply!")
             ' ErrName names the control that failed validation, so focus goes to it.
-            CType(Tabs.FindName(ErrName), Object).Focus()
+            Tabs.FindName(ErrName).Focus()
             STLog.Text = "Presentation NOT updated!"
         End If
     End Sub

@@ -143,7 +143,7 @@ Partial Public Class SlideShow
         SB.Duration = System.TimeSpan.FromSeconds(c * iSeconds)
         For p = 1 To c
             If SlideCanvas.Children.Count > p Then 'Need to reduce by 1 to compensate for index above
-                Dim o As Object = CType(SlideCanvas.Children.Item(p - 1), Object)
+                Dim o As Object = SlideCanvas.Children.Item(p - 1)
                 If o IsNot Nothing Then
                     Select Case o.GetType.ToString
                         Case "System.Windows.Controls.Image"
@@ -154,8 +154,7 @@ Partial Public Class SlideShow
                             End If
 
                             'Break out of sequence to play video and pause switcher timeline instead
-                            Dim vmt As MediaTimeline = DoVideoMTL(o, (p - 1) * iSeconds, iSeconds) 'Break out of sequence to play video and pause switcher timeline instead
-                            SB.Children.Add(vmt)
+                            SB.Children.Add(DoVideoMTL(o, (p - 1) * iSeconds, iSeconds)) 'Break out of sequence to play video and pause switcher timeline instead
                             SetTransition(o.Name, p * iSeconds)
                     End Select
                 End If
@@ -163,8 +162,7 @@ Partial Public Class SlideShow
         Next
 
         If CurrentVideo <> "" Then
-            Dim vmt As MediaTimeline = DoVideoMTL(SlideCanvas.Children(c), (p - 1) * iSeconds, iSeconds)
-            SB.Children.Add(vmt)
+            SB.Children.Add(DoVideoMTL(SlideCanvas.Children(c), (p - 1) * iSeconds, iSeconds))
         End If
 
         ' Passing True makes the storyboard controllable. The Stop, Remove and GetCurrentState
