@@ -63,17 +63,17 @@ Module Globals
 
     'Module to easy initialise globals and also to hand database interaction
     Sub Init()
-        PTList.Add(New ListClass(2, "Demo"))
-        PTList.Add(New ListClass(-2, "Demo - Render"))
-        PTList.Add(New ListClass(5, "Device"))
-        PTList.Add(New ListClass(-5, "Device - Render"))
-        PTList.Add(New ListClass(0, "Hardware Player"))
-        PTList.Add(New ListClass(-4, "Proof"))
-        PTList.Add(New ListClass(1, "Recorder"))
-        PTList.Add(New ListClass(-6, "Render Main"))
-        PTList.Add(New ListClass(-7, "Render Worker"))
-        PTList.Add(New ListClass(3, "USB"))
-        PTList.Add(New ListClass(-3, "USB - Render"))
+        PTList.Add(New ListClass(Demo, "Demo"))
+        PTList.Add(New ListClass(DemoRend, "Demo - Render"))
+        PTList.Add(New ListClass(Device, "Device"))
+        PTList.Add(New ListClass(DeviceRend, "Device - Render"))
+        PTList.Add(New ListClass(Player, "Hardware Player"))
+        PTList.Add(New ListClass(Proof, "Proof"))
+        PTList.Add(New ListClass(Recorder, "Recorder"))
+        PTList.Add(New ListClass(RenderM, "Render Main"))
+        PTList.Add(New ListClass(RenderW, "Render Worker"))
+        PTList.Add(New ListClass(USB, "USB"))
+        PTList.Add(New ListClass(USBRend, "USB - Render"))
     End Sub
 
     Function InList(ID As Long, Test As List(Of ListClass)) As Boolean

@@ -475,8 +475,8 @@ Partial Public Class MainWindow
                 PlayType.Text = Globals.PTSet(PL.GetInt16(15))
                 PlayType.IsEnabled = ShowAll
                 Ignore = False
-                ' Player type 1 never enables Connect.
-                If PL.GetInt16(15) <> 1 Then
+                ' A Recorder never enables Connect.
+                If PL.GetInt16(15) <> Globals.Recorder Then
                     PlayConnect.IsEnabled = True
                 End If
                 If PL.FieldCount > 18 Then

@@ -228,7 +228,7 @@ Partial Public Class MainWindow
         If CancelSelect = False Then
             If PlayTypeGet.Contains("Demo") Then
                 CancelSelect = True
-                For i = 1 To 14
+                For i = 1 To Globals.MaxScrn
                     If sender.name <> "PlaySize" & i Then DirectCast(Main.FindName("PlaySize" & i), ComboBox).SelectedIndex = sender.SelectedIndex
                 Next
                 CancelSelect = False

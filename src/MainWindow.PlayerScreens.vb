@@ -208,8 +208,8 @@ Partial Public Class MainWindow
         PlayDoMod.Items.Clear()
         PlayCmdAll.Visibility = Visibility.Hidden
         PlayCmdAll.IsChecked = False
-        ' Types that do not set a count get 14 screens.
-        Dim NoOfScreen As Integer = 14
+        ' Types that do not set a count get MaxScrn (14) screens.
+        Dim NoOfScreen As Integer = Globals.MaxScrn
         Select Case PType
             Case -20 'Blank
                 PlayConfigGrid.Visibility = Visibility.Visible

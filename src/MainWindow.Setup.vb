@@ -516,7 +516,7 @@ Partial Public Class MainWindow
                 'Playlist Scheduling grids
                 AddHandler CType(Main.FindName("PlaySize" + CStr(I)), ComboBox).SelectionChanged, AddressOf PlaySize_SelectionChanged
             End If
-            If I > 0 And I < 15 Then
+            If I > 0 And I <= MaxScrn Then
                 PlayScreenNo.Items.Add(I.ToString)
                 Dim LB As ListBox = CType(Main.FindName("PlayUnitList" + CStr(I)), ListBox)
                 AddHandler LB.MouseDoubleClick, AddressOf PlayUnitList_DoubleClick

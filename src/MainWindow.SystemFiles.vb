@@ -95,12 +95,12 @@ Partial Public Class MainWindow
             For Each LC As ListClass In SystRendStatus
                 Dim LCL As Label = SystRendStatusFind(LC)
                 LCL.Tag = LC.ID
-                ' Only types "-6" and "-7" set a letter; other types keep the label's current
-                ' content.
+                ' Only the RenderM and RenderW types set a letter; other types keep the label's
+                ' current content.
                 Select Case LC.Type
-                    Case "-6"
+                    Case CStr(Globals.RenderM)
                         LCL.Content = "M"
-                    Case "-7"
+                    Case CStr(Globals.RenderW)
                         LCL.Content = "W"
                 End Select
                 LCL.ToolTip = LC.Name
@@ -364,7 +364,7 @@ Partial Public Class MainWindow
         FileName = SystFolderList.SelectedItem.FolderName & "\" & SystFileList.SelectedItem.Text
 
         ' Files matching neither extension list leave the preview empty.
-        If FindExt(FileName, ".BMP.GIF.GIFF.JPG.JPEG.PNG.TIFF") Then
+        If FindExt(FileName, Globals.ImageFilters) Then
             Try
                 Dim ThisImage As New PictureControl
                 ThisImage.Width = SystPreview.ActualWidth
@@ -383,7 +383,7 @@ Partial Public Class MainWindow
             End Try
         End If
 
-        If FindExt(FileName, ".AVI.MOV.MPG.MPEG.MP4.WMV") Then
+        If FindExt(FileName, Globals.VideoFilters) Then
             Try
                 Dim ThisMedia As MediaElement
                 ThisMedia = New MediaElement

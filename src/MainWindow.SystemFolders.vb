@@ -34,14 +34,14 @@ Partial Public Class MainWindow
                     Dim SrcF As String = SystFolderList.SelectedItem.FolderName
                     Dim SFF As String = SrcF & "\" & SystFileList.SelectedItem.Text
                     Dim TxtChg As String = ""
-                    If FindExt(SFF, ".BMP.GIF.GIFF.JPG.JPEG.PNG.TIFF") Then
+                    If FindExt(SFF, Globals.ImageFilters) Then
                         TxtChg = SystCheckForFile("Template Background for ", "Template.BackGround", SrcF, SystFileList.SelectedItem.Text)
                         TxtChg += SystCheckForFile("Image Source for ", "TempObject.Source", SrcF, SystFileList.SelectedItem.Text)
                         TxtChg += SystCheckForFile("Object Back colour for ", "TempObject.BackColour", SrcF, SystFileList.SelectedItem.Text)
                         TxtChg += SystCheckForFile("Object Fore Colour for ", "TempObject.ForeColour", SrcF, SystFileList.SelectedItem.Text)
                         TxtChg += SystCheckForFile("Object Border Colour for ", "TempObject.BorderColour", SrcF, SystFileList.SelectedItem.Text)
                     End If
-                    If FindExt(SFF, ".AVI.MOV.MPG.MPEG.MP4.WMV") Then
+                    If FindExt(SFF, Globals.VideoFilters) Then
                         TxtChg += SystCheckForFile("Video Source for ", "TempObject.Source", SrcF, SystFileList.SelectedItem.Text)
                     End If
                     ' The header is added only when at least one reference was found. An empty
@@ -85,14 +85,14 @@ Partial Public Class MainWindow
             ' to spaces in prompts.
             Dim FileName As String = FolderName & "/" & SystFileList.SelectedItem.Text
             Dim ChkTxt As String = ""
-            If FindExt(FileName, ".BMP.GIF.GIFF.JPG.JPEG.PNG.TIFF") Then
+            If FindExt(FileName, Globals.ImageFilters) Then
                 ChkTxt = SystCheckForFile("Template Background For ", "Template.BackGround", FolderName, SystFileList.SelectedItem.Text)
                 ChkTxt += SystCheckForFile("Image Source For ", "TempObject.Source", FolderName, SystFileList.SelectedItem.Text)
                 ChkTxt += SystCheckForFile("Object Back colour For ", "TempObject.BackColour", FolderName, SystFileList.SelectedItem.Text)
                 ChkTxt += SystCheckForFile("Object Fore Colour For ", "TempObject.ForeColour", FolderName, SystFileList.SelectedItem.Text)
                 ChkTxt += SystCheckForFile("Object Border Colour For ", "TempObject.BorderColour", FolderName, SystFileList.SelectedItem.Text)
             End If
-            If FindExt(FileName, ".AVI.MOV.MPG.MPEG.MP4.WMV") Then
+            If FindExt(FileName, Globals.VideoFilters) Then
                 ChkTxt = SystCheckForFile("Video Source For ", "TempObject.Source", FolderName, SystFileList.SelectedItem.Text)
             End If
 
@@ -245,7 +245,7 @@ Partial Public Class MainWindow
                     End If
                     ' Only image files can appear in background and colour fields. Video moves
                     ' update Source alone, matching the checks made before the move.
-                    If FindExt(TC.Name, ".BMP.GIF.GIFF.JPG.JPEG.PNG.TIFF") Then
+                    If FindExt(TC.Name, Globals.ImageFilters) Then
                         SystBW.ReportProgress(50, TC)
                         If DBExecute("UPDATE template SET BackGround=REPLACE(BackGround,'" & Globals.DBs(N) & "','" & Globals.DBs(F) & "') WHERE BackGround LIKE '%" & Globals.DBs(N) & "%';", "") <> 0 Then
                             TC.Status += Globals.DBCount

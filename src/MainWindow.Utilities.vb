@@ -484,11 +484,11 @@ Partial Public Class MainWindow
         Dim FirstSlide As Object = Nothing
         Dim ZLevel As Integer = (Files.Split("|")).Count
         For Each FL In Files.Split("|")
-            If FindExt(FL, ".BMP.GIF.GIFF.JPG.JPEG.PNG.TIFF") Then
+            If FindExt(FL, Globals.ImageFilters) Then
                 SW.Add(SwitcherAddImage(FL, ZLevel, Width, Height, SW.Stretch))
                 If FirstSlide Is Nothing Then FirstSlide = SwitcherAddImage(FL, 0, Width, Height, SW.Stretch)
             End If
-            If FindExt(FL, ".AVI.MOV.MPG.MPEG.MP4.WMV") Then
+            If FindExt(FL, Globals.VideoFilters) Then
                 SW.Add(SwitcherAddVideo(FL, ZLevel, Width, Height, SW.Stretch))
                 If FirstSlide Is Nothing Then FirstSlide = SwitcherAddVideo(FL, 0, Width, Height, SW.Stretch)
             End If
