@@ -51,31 +51,11 @@ Partial Public Class MainWindow
                     TempName2 = ""
                 End If
                 Cnt += 1
-                Dim RTBDL As FlowDocument = New FlowDocument
-                Dim MS As New MemoryStream
-                Dim ByT As Byte() = New UTF8Encoding().GetBytes(TL.Type)
-                MS.Write(ByT, 0, ByT.Length)
-                MS.Position = 0
-                Dim RTR As New TextRange(RTBDL.ContentStart, RTBDL.ContentEnd)
-                Try
-                    ' The source is tried as RTF, then XAML, then plain text. If all three fail,
-                    ' RTBDL is set to Nothing.
-                    RTR.Load(MS, DataFormats.Rtf)
-                Catch ex As Exception
-                    Try
-                        MS.Position = 0
-                        RTR.Load(MS, DataFormats.Xaml)
-                    Catch ex2 As Exception
-                        Try
-                            MS.Position = 0
-                            RTR.Load(MS, DataFormats.Text)
-                        Catch ex3 As Exception
-                            RTBDL = Nothing
-                        End Try
-                    End Try
-                End Try
-                MS.Dispose()
-                If RTR IsNot Nothing Then
+                ' The source is tried as RTF, then XAML, then plain text; Nothing means all
+                ' three failed.
+                Dim RTBDL As FlowDocument = TempDocumentLoad(TL.Type)
+                If RTBDL IsNot Nothing Then
+                    Dim RTR As New TextRange(RTBDL.ContentStart, RTBDL.ContentEnd)
                     ' TextRange.Text separates paragraphs with CR LF. Splitting on CR leaves the
                     ' LF at the start of the next piece, and Trim removes it.
                     Dim TLines As String() = RTR.Text.Split(Chr(13))
