@@ -168,13 +168,8 @@ Partial Public Class MainWindow
                             ' are removed by the CID deletes below or by the wipe block.
                             For Each Item In List
                                 Select Case Item.Type
-                                    Case "Player"
-                                        DBExecute("DELETE FROM player WHERE PID=" & Item.ID, "")
-                                        If Item.Data.Length >= 16 Then
-                                            DBExecute("DROP USER '" & Globals.DBs(Item.Data.Substring(0, 16)) & "';", "")
-                                        End If
-                                    Case "Player & Schedule"
-                                        DBExecute("DELETE FROM schedule WHERE PID=" & Item.ID, "")
+                                    Case "Player", "Player & Schedule"
+                                        If Item.Type = "Player & Schedule" Then DBExecute("DELETE FROM schedule WHERE PID=" & Item.ID, "")
                                         DBExecute("DELETE FROM player WHERE PID=" & Item.ID, "")
                                         If Item.Data.Length >= 16 Then
                                             ' Data is filled only for the player control types
