@@ -99,7 +99,7 @@ Partial Public Class MainWindow
             CPStrColl = My.Settings.PreviewLast
             If CPStrColl IsNot Nothing Then
                 For Each CurStr As String In CPStrColl
-                    If CurStr.Length = UName.Length + "yyyyMMddHHmmss".Length AndAlso CurStr.StartsWith(UName, StringComparison.Ordinal) Then
+                    If IsUserPreviewEntry(CurStr) Then
                         UsrLastWrite = CurStr.Substring(UName.Length)
                         Exit For
                     End If
@@ -494,6 +494,14 @@ Partial Public Class MainWindow
 
     End Sub
 
+    ''' <summary>
+    ''' PreviewLast holds one entry per user: the user name followed by the yyyyMMddHHmmss time of
+    ''' the last preview copy.
+    ''' </summary>
+    Private Function IsUserPreviewEntry(Entry As String) As Boolean
+        Return Entry.Length = UName.Length + "yyyyMMddHHmmss".Length AndAlso Entry.StartsWith(UName, StringComparison.Ordinal)
+    End Function
+
     Private Sub CPBW_End(ByVal sender As Object, ByVal e As RunWorkerCompletedEventArgs)
 
         STComboRemove("CP")
@@ -502,7 +510,7 @@ Partial Public Class MainWindow
         If CPStrColl IsNot Nothing Then
             Dim CurStr As String = ""
             For Each StrItem As String In CPStrColl
-                If StrItem.Length = UName.Length + "yyyyMMddHHmmss".Length AndAlso StrItem.StartsWith(UName, StringComparison.Ordinal) Then
+                If IsUserPreviewEntry(StrItem) Then
                     CurStr = StrItem
                     Exit For
                 End If
