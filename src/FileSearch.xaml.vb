@@ -478,7 +478,7 @@ Public Class FileSearchWindow
         Dim CV As Boolean = True
         Try
             Dim DT As DirectoryInfo = New FileInfo(fURI).Directory
-            If DT.Name.Length >= 7 AndAlso DT.Name.Substring(0, 1).ToUpper = "Z" AndAlso IsNumeric(DT.Name.Substring(1, 6)) Then
+            If Globals.IsZFolderName(DT.Name) Then
                 CV = False
             End If
 

@@ -246,6 +246,13 @@ Module Globals
         End If
     End Function
 
+    ''' <summary>
+    ''' True for a folder name that is Z followed by six digits, such as Z000123.
+    ''' </summary>
+    Function IsZFolderName(Name As String) As Boolean
+        Return Name.Length >= 7 AndAlso Name.Substring(0, 1).ToUpper = "Z" AndAlso IsNumeric(Name.Substring(1, 6))
+    End Function
+
     Function DBs(STxt As String) As String
         'Handles setting up MySQL to receive the text as a string.
         STxt = Replace(STxt, "\", "\\")

@@ -219,7 +219,7 @@ Partial Public Class MainWindow
         Try
             With New FileInfo(fURI).Directory
                 ' Folders named Z plus six digits and the content root itself are not content.
-                If .Name.Length >= 7 AndAlso .Name.Substring(0, 1).ToUpper = "Z" AndAlso IsNumeric(.Name.Substring(1, 6)) Then res = False
+                If Globals.IsZFolderName(.Name) Then res = False
                 If ContentPath.FullName = .FullName Then res = False
             End With
         Catch ex As Exception : res = False : End Try
@@ -357,7 +357,7 @@ Partial Public Class MainWindow
         For Each DirI As DirectoryInfo In ContentPath.GetDirectories()
             Dim CL As Boolean = True
             ' Unless AllFiles is set, Z plus six digit folders are kept. Fonts is always kept.
-            If Not (AllFiles) AndAlso DirI.Name.Length >= 7 AndAlso DirI.Name.Substring(0, 1).ToUpper = "Z" AndAlso IsNumeric(DirI.Name.Substring(1, 6)) Then CL = False
+            If Not (AllFiles) AndAlso Globals.IsZFolderName(DirI.Name) Then CL = False
             If DirI.Name = "Fonts" Then CL = False
             If CL Then
                 For Each FileI As FileInfo In DirI.GetFiles()
