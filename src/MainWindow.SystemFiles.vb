@@ -309,7 +309,7 @@ Partial Public Class MainWindow
 
     Private Sub SystFolderList_PreviewMouseDoubleClick(ByVal sender As Object, ByVal e As MouseButtonEventArgs) Handles SystFolderList.PreviewMouseDoubleClick
 
-        RunProgram("explorer", "\\" & MainDB & "\" & LocalResourcePrefix & "\" & SystFolderList.SelectedItem.FolderName, False, False)
+        If SystFolderList.SelectedItem IsNot Nothing Then RunProgram("explorer", "\\" & MainDB & "\" & LocalResourcePrefix & "\" & SystFolderList.SelectedItem.FolderName, False, False)
 
     End Sub
 
@@ -360,6 +360,10 @@ Partial Public Class MainWindow
         Dim FileName As String
 
         If SystFileList.SelectedItem Is Nothing Then Exit Sub
+        ' A video's UnloadedBehavior is Manual, so it is closed here to release its file.
+        For Each Shown As UIElement In SystPreview.Children
+            If TypeOf Shown Is MediaElement Then CType(Shown, MediaElement).Close()
+        Next
         SystPreview.Children.Clear()
         FileName = SystFolderList.SelectedItem.FolderName & "\" & SystFileList.SelectedItem.Text
 

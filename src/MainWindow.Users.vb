@@ -198,7 +198,7 @@ Partial Public Class MainWindow
                                                                       If X = CStr(UserUser.Tag) Then UserLastDate.Text = LL(0)
                                                                   End Sub)
                 Dispatcher.BeginInvoke(DispatcherPriority.Normal, Sub()
-                                                                      If X = CStr(UserUser.Tag) Then UserLastVersion.Text = LL(2)
+                                                                      If X = CStr(UserUser.Tag) Then UserLastVersion.Text = If(LastLogin.Contains(" from "), LL(LL.Length - 1), "")
                                                                   End Sub)
             End If
         End If

@@ -172,7 +172,7 @@ Partial Public Class MainWindow
     Private Function MatchCount(Tst As String, Chk As String) As Integer
 
         Dim MC As Integer = 0
-        For Loopy = 0 To Chk.Length - 1
+        For Loopy = 0 To Math.Min(Tst.Length, Chk.Length) - 1
             If Tst.Substring(Loopy, 1) <> Chk.Substring(Loopy, 1) Then Exit For
             MC += 1
         Next
@@ -310,7 +310,10 @@ Partial Public Class MainWindow
 
     Private Sub RPBW_Start(RPID As Integer, Title As String, Cmd As String, PID As Long)
 
-        RPBWList.Add(New ListClass(RPID, Title, Cmd, "RP" & RPID, PID))
+        ' The worker walks and trims the list on its own thread, so each change is locked.
+        SyncLock RPBWList
+            RPBWList.Add(New ListClass(RPID, Title, Cmd, "RP" & RPID, PID))
+        End SyncLock
         STComboAdd("RP" & RPID, Title)
         If PlayBackWorker.IsBusy = False Then PlayBackWorker.RunWorkerAsync()
 
@@ -319,7 +322,11 @@ Partial Public Class MainWindow
     Private Sub RPBW_DoWork(sender As Object, e As System.ComponentModel.DoWorkEventArgs) Handles PlayBackWorker.DoWork
 
         Do While RPBWList.Count > 0
-            For Each rp In RPBWList
+            Dim Tasks As ListClass()
+            SyncLock RPBWList
+                Tasks = RPBWList.ToArray
+            End SyncLock
+            For Each rp In Tasks
                 If rp.ID > 0 Then
                     Dim SQL As String = "SELECT Ok,Command,0 AS Pect,Error,Item,Error FROM mods WHERE MID=" & rp.ID
                     If DbHost = MainDB Then SQL = "SELECT mods.Ok, mods.Pect, rendertask.RTPect, rendertask.RTTitle, rendertask.RTStatus, mods.ErrLog FROM mods LEFT JOIN rendertask ON mods.RTID = rendertask.RTID WHERE mods.MID=" & rp.ID
@@ -356,9 +363,11 @@ Partial Public Class MainWindow
                 End If
                 If PlayBackWorker.CancellationPending Then Exit For
             Next
-            For x = RPBWList.Count - 1 To 0 Step -1
-                If RPBWList(x).ID = 0 Then RPBWList.RemoveAt(x)
-            Next
+            SyncLock RPBWList
+                For x = RPBWList.Count - 1 To 0 Step -1
+                    If RPBWList(x).ID = 0 Then RPBWList.RemoveAt(x)
+                Next
+            End SyncLock
             For x = 1 To 5 'Pause before trying again
                 If PlayBackWorker.CancellationPending Then Exit Sub
                 Thread.Sleep(1000)

@@ -65,9 +65,17 @@ Partial Public Class ProductItem
             Return bAllowEdit
         End Get
         Set(value As Boolean)
+            Dim WasEdit As Boolean = bAllowEdit
             bAllowEdit = value
 
             If bAllowEdit = True Then
+                ' Display mode may show the sold-out label, so the boxes get the real prices back
+                ' from Tag.
+                If Not WasEdit Then
+                    tbPrice1.Text = tbPrice1.Tag
+                    tbPrice2.Text = tbPrice2.Tag
+                    tbPrice3.Text = tbPrice3.Tag
+                End If
                 Dim TB As TextBox
                 For Each O As UIElement In Main.Children
                     ' Only exact TextBox children match here. The combo box, check box and drag
@@ -123,6 +131,17 @@ Partial Public Class ProductItem
                 cbSoldOut.Visibility = Visibility.Visible
                 gDrag.Visibility = Visibility.Visible
             Else
+                ' The edited prices are kept in Tag, where display mode reads them.
+                If WasEdit Then
+                    tbPrice1.Tag = tbPrice1.Text
+                    tbPrice2.Tag = tbPrice2.Text
+                    tbPrice3.Tag = tbPrice3.Text
+                    If cbSoldOut.IsChecked = True Then
+                        tbPrice1.Text = "Sold out"
+                        tbPrice2.Text = "Sold out"
+                        tbPrice3.Text = "Sold out"
+                    End If
+                End If
                 ' Display mode rebuilds everything from ItemLayout and the stored font, size,
                 ' style and weight.
                 LayoutUpdate()
@@ -333,16 +352,19 @@ Partial Public Class ProductItem
             Return cbSoldOut.IsChecked
         End Get
         Set(value As Boolean)
+            Dim WasSoldOut As Boolean = cbSoldOut.IsChecked
             cbSoldOut.IsChecked = value
 
             ' In edit mode only the check box changes and the price boxes keep their real values.
             If bAllowEdit = False Then
                 If value = True Then
-                    ' The shown prices are saved in Tag before being overwritten. Clearing SoldOut
-                    ' copies them back.
-                    tbPrice1.Tag = tbPrice1.Text
-                    tbPrice2.Tag = tbPrice2.Text
-                    tbPrice3.Tag = tbPrice3.Text
+                    ' The shown prices are saved in Tag before being overwritten, unless the label
+                    ' is already shown. Clearing SoldOut copies them back.
+                    If Not WasSoldOut Then
+                        tbPrice1.Tag = tbPrice1.Text
+                        tbPrice2.Tag = tbPrice2.Text
+                        tbPrice3.Tag = tbPrice3.Text
+                    End If
 
                     tbPrice1.Text = "Sold out"
                     tbPrice2.Text = "Sold out"

@@ -419,9 +419,9 @@ Xit:
             End If
 
             ' Value is turned into a percentage. For example, Value 25 and Max 200 give 12.5,
-            ' which CInt rounds to even as 12. When Max is 0 the division gives Infinity or NaN,
-            ' and CInt then throws OverflowException.
-            T.Value = CInt(Value / Max * 100)
+            ' which CInt rounds to even as 12. When Max is 0 there is no percentage, and the bar
+            ' keeps its value.
+            If Max <> 0 Then T.Value = CInt(Value / Max * 100)
             If ErrLog <> "" Then
                 T.ErrLog = ErrLog
             End If
@@ -435,7 +435,7 @@ Xit:
                     STCombo.Text = Txt
                 End If
 
-                STCombo.Value = CInt(Value / Max * 100)
+                If Max <> 0 Then STCombo.Value = CInt(Value / Max * 100)
                 If ErrLog <> "" Then
                     STCombo.ErrLog = ErrLog
                 End If
