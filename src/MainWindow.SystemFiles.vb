@@ -320,8 +320,8 @@ Partial Public Class MainWindow
         Dim Files As Array
         Dim File As FileInfo
 
-        If SystFolderList.SelectedItem Is Nothing Then Exit Sub
         SystFileList.Items.Clear()
+        If SystFolderList.SelectedItem Is Nothing Then Exit Sub
         FolderName = SystFolderList.SelectedItem.FolderName
         ' Z folders allow drops only when the name contains "LorbeFen"; the others are marked
         ' "CUSTOMER" on the delete button.
@@ -355,16 +355,22 @@ Partial Public Class MainWindow
 
     End Sub
 
-    Private Sub SystFileList_SelectionChanged(ByVal sender As Object, ByVal e As Controls.SelectionChangedEventArgs) Handles SystFileList.SelectionChanged
+    Private Sub SystPreviewClear()
 
-        Dim FileName As String
-
-        If SystFileList.SelectedItem Is Nothing Then Exit Sub
         ' A video's UnloadedBehavior is Manual, so it is closed here to release its file.
         For Each Shown As UIElement In SystPreview.Children
             If TypeOf Shown Is MediaElement Then CType(Shown, MediaElement).Close()
         Next
         SystPreview.Children.Clear()
+
+    End Sub
+
+    Private Sub SystFileList_SelectionChanged(ByVal sender As Object, ByVal e As Controls.SelectionChangedEventArgs) Handles SystFileList.SelectionChanged
+
+        Dim FileName As String
+
+        If SystFileList.SelectedItem Is Nothing Then Exit Sub
+        SystPreviewClear()
         FileName = SystFolderList.SelectedItem.FolderName & "\" & SystFileList.SelectedItem.Text
 
         ' Files matching neither extension list leave the preview empty.
@@ -422,11 +428,15 @@ Partial Public Class MainWindow
 
         If e.Key <> Key.Return Then Exit Sub
         TB.Text = RemoveFile(TB.Text)
-        ' Nothing is queued when the name is unchanged. Otherwise the preview is cleared and the
-        ' rename added to SystRename; the worker is started only when idle.
+        ' Nothing is queued when the name is unchanged or already taken. Otherwise the preview is
+        ' cleared and the rename added to SystRename; the worker is started only when idle.
         If TB.Tag <> TB.Text Then
-            SystPreview.Children.Clear()
+            SystPreviewClear()
             FolderName = SystFolderList.SelectedItem.FolderName
+            If New FileInfo("\\" & MainDB & "\" & LocalResourcePrefix & "\" & FolderName & "\" & TB.Text).Exists Then
+                MsgBox("Content file " & FolderName & "\" & TB.Text & " already exists!", vbOKOnly, "Cannot Rename!")
+                Exit Sub
+            End If
             SystRename.Add(New ContClass(0, FolderName & "\" & TB.Text, FolderName & "\" & TB.Tag, "Rename", TB))
             If Not SystBW.IsBusy Then
                 STComboAdd("CFR", "Renaming Content File, please wait ...")

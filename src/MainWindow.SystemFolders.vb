@@ -18,9 +18,10 @@ Partial Public Class MainWindow
 #Region "Folders"
 
     Private Sub SystFolderList_Drop(sender As Object, e As DragEventArgs) Handles SystFolderList.Drop
-        If e.Data.GetDataPresent("SystFile") Then
+        ' SystFileSel is a folder only when the drag passed over a folder name.
+        If e.Data.GetDataPresent("SystFile") AndAlso TypeOf SystFileSel Is ObjectControl Then
             Mouse.OverrideCursor = Cursors.Wait
-            SystPreview.Children.Clear()
+            SystPreviewClear()
             ' Read the target folder before SystFileSel is cleared two lines below.
             Dim SF As String = SystFileSel.FolderName
             SystFolderGF(False)
@@ -77,7 +78,7 @@ Partial Public Class MainWindow
     Private Sub SystDelete_Click(sender As Object, e As RoutedEventArgs) Handles SystDelete.Click
         If SystFileList.SelectedItem IsNot Nothing Then
             Mouse.OverrideCursor = Cursors.Wait
-            SystPreview.Children.Clear()
+            SystPreviewClear()
             ' Lets the cleared preview repaint before the reference queries run.
             Globals.DoEvents()
             Dim FolderName As String = SystFolderList.SelectedItem.FolderName
@@ -297,7 +298,7 @@ Partial Public Class MainWindow
         If e.ProgressPercentage < 100 Then
         ElseIf FC.Err.Length = 0 Then
             TBox.Background = Brushes.Green
-            TBox.Tag = FC.Name
+            TBox.Tag = TBox.Text
             If FC.Status > 0 Then
                 LogIt(FC.Type & " Content file " & FC.Path & " to " & FC.Name & " with " & FC.Status & " database updates")
                 TBox.ToolTip = FC.Type & " " & FC.Path & " to " & FC.Name & " with " & FC.Status & " database updates"

@@ -265,7 +265,7 @@ Partial Public Class MainWindow
                 Case 0
                     errfocus = "UserPass"
                     errmsg = "Password must contain numbers, lower and upper case letters!"
-                Case Is >= 7
+                Case 7, 15
                     If UserPass.Password.ToLower.Contains(UserUser.Text.ToLower) Then
                         errfocus = "UserPass"
                         errmsg = "Password must NOT contain Username!"
@@ -319,6 +319,7 @@ Partial Public Class MainWindow
                             Uid = DBLID
                             DBExecute("UPDATE user SET PData=AES_ENCRYPT('" & EnCPass & "','" & UserUser.Text & "') WHERE UID=" & Uid, "")
                             UserListFillList(Uid)
+                            If UserList.SelectedIndex < 0 Then UserUpdate(-1)
                             UserApp.Tag = "EDIT"
                             STLog.Text = "New User added"
                             BDCChange("New User " & DBs(UserFull.Text), "IUSER", Uid)
@@ -361,6 +362,7 @@ Partial Public Class MainWindow
 
                         DBExecute("UPDATE user SET PData=AES_ENCRYPT('" & EnCPass & "','" & UserUser.Text & "') WHERE UID=" & US.ID, "")
                         UserListFillList(US.ID)
+                        If UserList.SelectedIndex < 0 Then UserUpdate(-1)
 
                         DBExecute("GRANT USAGE ON *.* TO '" & UserUser.Text & "'@'%' IDENTIFIED BY '" & EnCPass.Substring(0, 16) & "';", "")
                         STLog.Text = "User updated"
