@@ -136,11 +136,7 @@ Partial Public Class ProductItem
                     tbPrice1.Tag = tbPrice1.Text
                     tbPrice2.Tag = tbPrice2.Text
                     tbPrice3.Tag = tbPrice3.Text
-                    If cbSoldOut.IsChecked = True Then
-                        tbPrice1.Text = "Sold out"
-                        tbPrice2.Text = "Sold out"
-                        tbPrice3.Text = "Sold out"
-                    End If
+                    If cbSoldOut.IsChecked = True Then SoldOut = True
                 End If
                 ' Display mode rebuilds everything from ItemLayout and the stored font, size,
                 ' style and weight.
